@@ -99,7 +99,7 @@ Public Class UdpRemoteCmd
         Return 0
     End Function
 
-    Public Function Send(ByVal str As String, ByRef errs As String) As Boolean
+    Public Function Send(ByVal str As String, ByRef errs As String) As Boolean Implements I1400ComPort.Send
         Dim sendBytes As Byte()
         Dim bytessw As Integer
         ' LF terminates each command. ASCII encoding turns non-ASCII characters into '?'.
@@ -113,12 +113,14 @@ Public Class UdpRemoteCmd
     End Function
 
 
-    Public ReadOnly Property Available As Integer Implements I1400ComPort.Available
+    Public ReadOnly Property Available As Integer
         Get
             Available = UdpClient.Available
         End Get
     End Property
 
+    Public Sub Query(ByVal BusLine As Integer, ByVal Query As String, ByRef Answer As String, ByVal TimeoutMs As Integer, ByRef errs As String) Implements I1400ComPort.Query
+    End Sub
     Public ReadOnly Property IsQuerySupported As Boolean Implements I1400ComPort.IsQuerySupported
         Get
             Return False

@@ -31,7 +31,7 @@ Public Class clIXRARIX1403
             IsTedsValid = True
         Else
             MsgBox("The TEDS is corrupted," & vbCrLf &
-                   "please store new values.", vbExclamation + vbOKOnly + vbDefaultButton1,
+                   "please store new values.", vbExclamation Or vbOKOnly Or vbDefaultButton1,
                    "TEDS-Error")
         End If
     End Sub

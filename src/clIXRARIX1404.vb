@@ -316,7 +316,7 @@ Public Class clIXRARIX1404
     End Sub
 
 
-    Public Sub ReadTedsFromFile(ByVal FilePathName As String)
+    Public Overloads Sub ReadTedsFromFile(ByVal FilePathName As String)
         ' The whole file goes to ReadTedsFromString; a missing file throws from the StreamReader
         ' constructor.
         Dim sr As New StreamReader(FilePathName)
@@ -2029,7 +2029,7 @@ Public Class clIXRARIX1404
     ''' <summary>
     ''' Starts readout of logging data. 
     ''' </summary>
-    Public Sub BeginReadoutData(ByVal SensorMask As Integer, ByVal SecondsRequested As Integer,
+    Public Overloads Sub BeginReadoutData(ByVal SensorMask As Integer, ByVal SecondsRequested As Integer,
                                 ByVal Method As eReadoutMethod, ByVal IsRawData As Boolean)
         Dim ansStr As String = ""
         Dim pointsExpected As Integer

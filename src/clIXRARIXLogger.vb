@@ -130,6 +130,9 @@ Public MustInherit Class clIXRARIXLogger
         Aux2 = 8
         Aux3 = 16
         Aux4 = 32
+        Press = 64
+        Temp = Tempr
+        All = Tempr Or Humi Or Aux1 Or Aux2 Or Aux3 Or Aux4 Or Press
     End Enum
 
     Public Tempr As New clYVector

@@ -79,6 +79,27 @@ Public Partial Class clSettings
         IsDirty = False
     End Sub
 
+    ''' <summary>
+    ''' Reads the file that SaveToIni writes: [SECTION] lines, then KEY=VALUE lines. Blank lines,
+    ''' lines starting with ";" and lines without "=" are skipped. A missing file throws.
+    ''' </summary>
+    Private Sub LoadFromIni()
+        Dim Lines() As String = System.IO.File.ReadAllLines(FileName)
+        Dim CurrentSection As String = ""
+        Dim eq As Integer
+        Section = Nothing
+        For Each s As String In Lines
+            s = s.Trim()
+            If s.StartsWith("[") AndAlso s.EndsWith("]") Then
+                CurrentSection = s.Substring(1, s.Length - 2)
+            ElseIf Not s.StartsWith(";") Then
+                eq = s.IndexOf("=")
+                If eq > 0 Then PutItem(CurrentSection, s.Substring(0, eq).Trim(), s.Substring(eq + 1).Trim())
+            End If
+        Next
+        IsDirty = False
+    End Sub
+
     Public Function GetItem(ByVal SectionName As String, ByVal Key As String, ByVal DefaultValue As String) As String
         If Section Is Nothing Then
             Return DefaultValue

@@ -1,0 +1,5 @@
+''' <summary>
+''' Minimum, maximum and number of divisions of a graph axis (clGraphXaxis, clGraphYaxis).
+''' </summary>
+Public Class fAxisSettings
+End Class

@@ -1,0 +1,3 @@
+Partial Class fBeltSetup
+    Inherits System.Windows.Forms.Form
+End Class

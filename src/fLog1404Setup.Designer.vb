@@ -1,0 +1,3 @@
+Partial Class fLog1404Setup
+    Inherits System.Windows.Forms.Form
+End Class

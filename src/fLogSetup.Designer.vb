@@ -1,0 +1,3 @@
+Partial Class fLogSetup
+    Inherits System.Windows.Forms.Form
+End Class

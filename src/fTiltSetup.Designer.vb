@@ -1,0 +1,3 @@
+Partial Class fTiltSetup
+    Inherits System.Windows.Forms.Form
+End Class
