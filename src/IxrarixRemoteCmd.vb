@@ -71,9 +71,9 @@ Public Class Ixrarix1407RemoteCmd
             slist = ReceiveUdpString(1000)
             ' The identify reply must hold "IXRARIX1407", a 4-character serial and a 4-character
             ' firmware revision; any other reply leaves Open False.
-            If (slist.Length >= 15) AndAlso (slist.Substring(0, 7) = "IXRARIX1407") Then
-                Serial = slist.Substring(7, 4)
-                FirmwareRevision = slist.Substring(11, 4)
+            If (slist.Length >= 19) AndAlso (slist.Substring(0, 11) = "IXRARIX1407") Then
+                Serial = slist.Substring(11, 4)
+                FirmwareRevision = slist.Substring(15, 4)
                 If (errs = "") Then Open = True Else Open = False
             End If
         End If

@@ -1,0 +1,50 @@
+Imports TiltView
+
+Public Class BusTests
+
+    <Fact>
+    Public Sub ScanOverUdpListsTheSensorsOfTheDataFile()
+        Using bus As New SimBusRun()
+            bus.Main.TvScanSensors()
+            Dim s = clIXRARIX1400Core.ScannedSensors
+            Assert.Equal(5, clIXRARIX1400Core.NumSensors.Total)
+            Assert.Equal({"1401AT", "1402", "1403", "1401H", "1404"}, s.Select(Function(x) x.TypeString).ToArray())
+            Assert.Equal({"3456", "10234", "5678", "7890", "11234"}, s.Select(Function(x) x.Serial).ToArray())
+            Assert.Equal("1AI20", s(1).Sensor.FirmwareRevision)
+            Assert.Equal("5 Sensors total.", bus.Main.StatusBar1.Panels(0).Text)
+            Assert.Equal({"3456", "10234", "5678", "7890", "11234"}, bus.Main.ListView1.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray())
+            Assert.Equal({"Tilt", "Tilt", "Belt", "Temp/Humi", "Temp/Humi"}, bus.Main.ListView1.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text).ToArray())
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData("IXRARIX1407")>
+    <InlineData("IXRARIX1409")>
+    Public Sub ScanOverIxrarixInterfacesSelectsTheBusLine(ByVal Port As String)
+        Using bus As New SimBusRun(Port, Function(t) t.Replace("TYPE=1403" & vbLf, "TYPE=1403" & vbLf & "LINE=2" & vbLf))
+            bus.Main.TvScanSensors()
+            Assert.Equal({"1401AT", "1402", "1401H", "1404"}, clIXRARIX1400Core.ScannedSensors.Select(Function(x) x.TypeString).ToArray())
+            bus.Main.RadioButton2.Checked = True
+            bus.Main.TvScanSensors()
+            Assert.Equal("5678", clIXRARIX1400Core.ScannedSensors.Single().Serial)
+            bus.Main.RadioButton1.Checked = True
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ScanThroughABusLibraryLoadedAsDll()
+        Using bus As New SimBusRun()
+            bus.Bif.Close()
+            Dim library As String = GetType(BusSim.BusCmdInterface).Assembly.Location
+            Dim rel As String = New Uri(Application.StartupPath & "/").MakeRelativeUri(New Uri(library)).ToString()
+            bus.Bif.Open("DLL", rel, bus.DataFile)
+            bus.Main.TvScanSensors()
+            Assert.Equal(5, clIXRARIX1400Core.NumSensors.Total)
+            File.WriteAllText(bus.DataFile, File.ReadAllText(bus.DataFile).Replace("SERIAL=5678", "SERIAL=5679"))
+            File.SetLastWriteTime(bus.DataFile, Now.AddSeconds(5))
+            bus.Main.TvScanSensors()
+            Assert.Equal("5679", clIXRARIX1400Core.ScannedSensors(2).Serial)
+        End Using
+    End Sub
+
+End Class
