@@ -25,7 +25,11 @@ Public Class IxrarixHid
     End Sub
 
     Public Sub StartNotifications(ByRef errs As String)
-        AddHandler HidSharp.DeviceList.Local.Changed, AddressOf DeviceListChanged
+        Try
+            AddHandler HidSharp.DeviceList.Local.Changed, AddressOf DeviceListChanged
+        Catch ex As Exception
+            errs = "[HID00] " & ex.Message
+        End Try
     End Sub
 
     Public Sub StopNotifications()
