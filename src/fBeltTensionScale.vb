@@ -42,7 +42,7 @@ Partial Public Class fBeltTensionScale
   Dim BlackBrush As New SolidBrush(Color.Black)
   Dim RedBrush As New SolidBrush(Color.OrangeRed)
   Dim GreenBrush As New SolidBrush(Color.LimeGreen)
-  Dim TriBrush As SolidBrush
+  Dim TriBrush As SolidBrush = GrayBrush
   Dim ScaleRectL As Rectangle
   Dim ScaleRectM As Rectangle
   Dim ScaleRectR As Rectangle
@@ -159,7 +159,7 @@ Partial Public Class fBeltTensionScale
 
   Public Sub UpdateDisplay(ByVal SensorIndex As Integer, ByVal TensionMicroVolts As Double)
     Dim tensionm As Single = CSng(TensionMicroVolts / LoadCellSens)
-    Dim SetPointTolerance As Single = LoadCells.Setpoints(CenterCombo.SelectedIndex).Tolerance
+    Dim SetPointTolerance As Single = If(LoadCells Is Nothing, 5, LoadCells.Setpoints(CenterCombo.SelectedIndex).Tolerance)
 
     Select Case ZeroStatus
       Case eZeroStatus.Zeroed
@@ -224,7 +224,7 @@ Partial Public Class fBeltTensionScale
     Dim LocStrSize As New SizeF
     Dim SizeOfStr As New SizeF
     Dim i As Integer
-    Dim SetPointTolerance As Single = LoadCells.Setpoints(CenterCombo.SelectedIndex).Tolerance
+    Dim SetPointTolerance As Single = If(LoadCells Is Nothing, 5, LoadCells.Setpoints(CenterCombo.SelectedIndex).Tolerance)
 
     ' Nothing is drawn until ResizeTensionScale sets IsVisible. HideAll clears it again.
     If IsVisible = False Then Exit Sub

@@ -40,8 +40,7 @@ Public Class BusTests
             bus.Bif.Open("DLL", rel, bus.DataFile)
             bus.Main.TvScanSensors()
             Assert.Equal(5, clIXRARIX1400Core.NumSensors.Total)
-            File.WriteAllText(bus.DataFile, File.ReadAllText(bus.DataFile).Replace("SERIAL=5678", "SERIAL=5679"))
-            File.SetLastWriteTime(bus.DataFile, Now.AddSeconds(5))
+            bus.ChangeData("SERIAL=5678", "SERIAL=5679")
             bus.Main.TvScanSensors()
             Assert.Equal("5679", clIXRARIX1400Core.ScannedSensors(2).Serial)
         End Using

@@ -49,6 +49,15 @@ Public Class SimBusRun
         End Get
     End Property
 
+    ''' <summary>
+    ''' Changes the data file while the stand-in runs; it reads the file again at the next query.
+    ''' </summary>
+    Public Sub ChangeData(ByVal OldText As String, ByVal NewText As String)
+        Dim t As Date = File.GetLastWriteTime(DataFile)
+        File.WriteAllText(DataFile, File.ReadAllText(DataFile).Replace(OldText, NewText))
+        File.SetLastWriteTime(DataFile, t.AddSeconds(1))
+    End Sub
+
     Public Sub SetField(ByVal Name As String, ByVal Value As Object)
         GetType(fTVmain).GetField(Name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(Main, Value)
     End Sub
@@ -74,6 +83,14 @@ Public Class SimBusRun
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        ' Leaves the main form idle for the next test, whatever this one left running.
+        Core.EndTiltMeasurementCycles()
+        Core.EndBeltMeasurementCycles()
+        For Each f As Form In Main.OwnedForms
+            f.Close()
+        Next
+        Dim status = GetType(fTVmain).GetField("TiltViewStatus", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        status.SetValue(Main, [Enum].ToObject(status.FieldType, 0))
         Try
             Bif.Close()
         Catch
