@@ -630,19 +630,19 @@ Public Class clIXRARIX1404
         Dim waktAh As Single    ' task related consumption, Ah per day
         Select Case MyBase.LoggerTeds.BatCap And &HF
             Case 0
-                totalAh = MyBase.LoggerTeds.BatCap \ 16 * 50
+                totalAh = (MyBase.LoggerTeds.BatCap \ 16) * 50
             Case 1
-                totalAh = MyBase.LoggerTeds.BatCap \ 16 * 150
+                totalAh = (MyBase.LoggerTeds.BatCap \ 16) * 150
             Case 2
-                totalAh = MyBase.LoggerTeds.BatCap \ 16 * 300
+                totalAh = (MyBase.LoggerTeds.BatCap \ 16) * 300
             Case Else
-                totalAh = MyBase.LoggerTeds.BatCap \ 16 * 50
+                totalAh = (MyBase.LoggerTeds.BatCap \ 16) * 50
         End Select
 
         ' Leak per day is (18 - high nibble of Consumption) × 86400 / 1 000 000. A high nibble of
         ' 2 gives 16 × 0.0864 = 1.3824.
         leakAh = (18 - MyBase.LoggerTeds.Consumption \ 16) * 86400 / 1000000
-        waktAh = 86400 \ MyBase.LogIntervalSeconds * (MyBase.LoggerTeds.Consumption And &HF) * 100 / 1000000  ' wakeup+comm
+        waktAh = (86400 \ MyBase.LogIntervalSeconds) * (MyBase.LoggerTeds.Consumption And &HF) * 100 / 1000000  ' wakeup+comm
         totalAh = totalAh - MyBase.LoggerTeds.Uptime * leakAh
         totalAh = totalAh - MyBase.LoggerTeds.LogEvents * (MyBase.LoggerTeds.Consumption And &HF) * 100 / 1000000
         ' Remaining charge is divided by the daily drain of leak plus wake-ups. CInt rounds to the
@@ -1804,6 +1804,7 @@ Public Class clIXRARIX1404
         ReDim MyBase.ReadoutInfo.Aux2(rh - 1)
         ReDim MyBase.ReadoutInfo.Aux3(rh - 1)
         ReDim MyBase.ReadoutInfo.Aux4(rh - 1)
+        rh = 0
 
         recidx = recidx + 4
 

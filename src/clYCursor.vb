@@ -36,7 +36,7 @@ Public Class clYCursor
     Public Sub New(ByVal XAxis As clGraphXaxis, ByVal YAxis As clGraphYaxis)
         ' Keeps references to the axis objects, so later limit changes on them move the cursor.
         Me.YAxis = YAxis
-        xAxis = XAxis
+        Me.xAxis = XAxis
     End Sub
 
     ''' <summary>
