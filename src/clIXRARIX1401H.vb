@@ -377,6 +377,7 @@ Public Class clIXRARIX1401H
         Temp2 = CType(16 * LogEvLvl + LogEvID, Byte)
         Temp = Temp + Temp2
         Temp3 = CType(Teds1401H.LogIntervalUnit, Byte) + 2
+        If Teds1401H.LogIntervalUnit = eLogIntervalUnits.hours Then Temp3 = 5
         Temp = Temp + Temp3
         If Teds1401H.CalAuxOfs < 0 Then
             Temp4 = CType(64 + Teds1401H.CalAuxOfs, Byte)

@@ -1,8 +1,25 @@
+''' <summary>
+''' TEDS of a belt tension sensor (1403): location, user string, averages and scales.
+''' </summary>
 Public Class fBeltSetup
-    Private Sensor As clIXRARIX1403
 
-    Public Overloads Function ShowDialog(ByVal owner As IWin32Window, ByVal Sensor As clIXRARIX1403) As DialogResult
-        Me.Sensor = Sensor
-        Return MyBase.ShowDialog(owner)
-    End Function
+    Private ReadOnly Property Belt As clIXRARIX1403
+        Get
+            Return DirectCast(Sensor, clIXRARIX1403)
+        End Get
+    End Property
+
+    Protected Overrides Sub ShowTeds()
+        MyBase.ShowTeds()
+        TextBox5.Text = Belt.Teds1403.NumAvg.ToString()
+        TextBox6.Text = Belt.Teds1403.ScaleVolt.ToString()
+        TextBox7.Text = Belt.Teds1403.ScaleNewton.ToString()
+    End Sub
+
+    Protected Overrides Sub TakeTeds()
+        MyBase.TakeTeds()
+        Belt.Teds1403.NumAvg = Integer.Parse(TextBox5.Text)
+        Belt.Teds1403.ScaleVolt = Integer.Parse(TextBox6.Text)
+        Belt.Teds1403.ScaleNewton = Integer.Parse(TextBox7.Text)
+    End Sub
 End Class
