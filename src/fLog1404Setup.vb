@@ -58,12 +58,4 @@ Public Class fLog1404Setup
     Protected Overrides Sub ReadTedsFromFile(ByVal Folder As String)
         Logger.ReadTedsFromFile(IO.Directory.GetFiles(Folder, "IXRARIX1404-" & Logger.BaseTeds.Serial & "-*.tbk").OrderBy(Function(f) IO.File.GetLastWriteTime(f)).Last())
     End Sub
-
-    Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
-        Try
-            Logger.ResetLoggerUpTime()
-        Catch ex As Exception
-            MsgBox(ex.Message, MsgBoxStyle.Exclamation, "Sensor Setup")
-        End Try
-    End Sub
 End Class

@@ -34,12 +34,4 @@ Public Class fLogSetup
         If Sensor Is Nothing Then Return
         TextBox7.Text = Logger.LogBuflenHours(ComboBox2.SelectedIndex, ComboBox1.SelectedIndex, CInt(Val(TextBox5.Text))).ToString("F1")
     End Sub
-
-    Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
-        Try
-            Logger.ResetLoggerUpTime()
-        Catch ex As Exception
-            MsgBox(ex.Message, MsgBoxStyle.Exclamation, "Sensor Setup")
-        End Try
-    End Sub
 End Class

@@ -3,7 +3,7 @@
 ''' the changed ones on OK, and backs them up to a file or restores them from one. The dialogs
 ''' hold the common fields under the same names: TextBox1 serial, TextBox2 calibration date,
 ''' TextBox3 location, TextBox4 user string, TextBox9 backup folder, Button1 backup, Button2
-''' restore, OK_Button and Cancel_Button.
+''' restore, OK_Button and Cancel_Button (and Button3 in the logger dialogs, the uptime reset).
 ''' </summary>
 Public Class fTedsSetup
     Inherits System.Windows.Forms.Form
@@ -25,6 +25,7 @@ Public Class fTedsSetup
             AddHandler Controls("Cancel_Button").Click, Sub() Sensor.IsTedsValid = False
             AddHandler Controls("Button1").Click, AddressOf BackupTeds
             AddHandler Controls("Button2").Click, AddressOf RestoreTeds
+            If Controls.ContainsKey("Button3") Then AddHandler Controls("Button3").Click, AddressOf ResetUptime
             IsJoined = True
         End If
         If Controls("TextBox9").Text = "" Then Controls("TextBox9").Text = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "IXRARIX", "TiltView")
@@ -78,6 +79,18 @@ Public Class fTedsSetup
             ShowTeds()
         Catch ex As Exception
             MsgBox("The TEDS could not be restored:" & vbCrLf & ex.Message, MsgBoxStyle.Exclamation, "Sensor Setup")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Button3 of the logger dialogs: resets the logger's uptime after a battery change.
+    ''' </summary>
+    Private Sub ResetUptime(ByVal sender As Object, ByVal e As EventArgs)
+        Dim Logger As Object = Sensor
+        Try
+            Logger.ResetLoggerUpTime()
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, "Sensor Setup")
         End Try
     End Sub
 

@@ -84,19 +84,21 @@ Public Class SetupTests
     End Sub
 
     <Fact>
-    Public Sub LoggerSetupWritesIntervalInHours()
+    Public Sub LoggerSetupWritesIntervalInHoursAndResetsUptime()
         Using bus As New SimBusRun()
             bus.Main.TvScanSensors()
             Edit(bus, 3, Sub(f)
                              SetText(f, "TextBox5", "2")
                              DirectCast(f.Controls("ComboBox1"), ComboBox).SelectedIndex = clIXRARIX1401H.eLogIntervalUnits.hours
                              Assert.Equal("5440.0", f.Controls("TextBox7").Text)    ' 2720 records of 2 h
+                             Click(f, "Button3")
                              Click(f, "OK_Button")
                          End Sub)
             Dim s = ReadBack(Of clIXRARIX1401H)(bus, 3)
             Assert.Equal(2, s.Teds1401H.LogIntervalValue)
             Assert.Equal(clIXRARIX1401H.eLogIntervalUnits.hours, s.Teds1401H.LogIntervalUnit)
             Assert.Equal("ROOM", s.BaseTeds.Location)
+            Assert.Equal(0, s.Teds1401H.Uptime)     ' reset after a battery change; the data file says 12 days
         End Using
     End Sub
 
