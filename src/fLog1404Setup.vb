@@ -49,6 +49,10 @@ Public Class fLog1404Setup
         Logger.LoggerTeds.LogSensors = CheckedChannels()
     End Sub
 
+    Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
+        ResetUptime(sender, e)
+    End Sub
+
     Private Sub ShowBuflen(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBox10.TextChanged, ComboBox1.SelectedIndexChanged, CheckedListBox1.SelectedIndexChanged
         If Sensor Is Nothing Then Return
         TextBox12.Text = Logger.LogBuflenHours(CheckedChannels(), ComboBox1.SelectedIndex, CInt(Val(TextBox10.Text))).ToString()

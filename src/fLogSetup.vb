@@ -30,6 +30,10 @@ Public Class fLogSetup
         Logger.Teds1401H.CalAuxOfs = Short.Parse(TextBox6.Text)
     End Sub
 
+    Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
+        ResetUptime(sender, e)
+    End Sub
+
     Private Sub ShowBuflen(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBox5.TextChanged, ComboBox1.SelectedIndexChanged, ComboBox2.SelectedIndexChanged
         If Sensor Is Nothing Then Return
         TextBox7.Text = Logger.LogBuflenHours(ComboBox2.SelectedIndex, ComboBox1.SelectedIndex, CInt(Val(TextBox5.Text))).ToString("F1")

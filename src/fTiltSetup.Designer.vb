@@ -19,14 +19,6 @@ Partial Class fTiltSetup
 
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Me.TextBox1Caption = New System.Windows.Forms.Label()
-        Me.TextBox1 = New System.Windows.Forms.TextBox()
-        Me.TextBox2Caption = New System.Windows.Forms.Label()
-        Me.TextBox2 = New System.Windows.Forms.TextBox()
-        Me.TextBox3Caption = New System.Windows.Forms.Label()
-        Me.TextBox3 = New System.Windows.Forms.TextBox()
-        Me.TextBox4Caption = New System.Windows.Forms.Label()
-        Me.TextBox4 = New System.Windows.Forms.TextBox()
         Me.TextBox5Caption = New System.Windows.Forms.Label()
         Me.TextBox5 = New System.Windows.Forms.TextBox()
         Me.TextBox6Caption = New System.Windows.Forms.Label()
@@ -35,193 +27,68 @@ Partial Class fTiltSetup
         Me.TextBox7 = New System.Windows.Forms.TextBox()
         Me.TextBox8Caption = New System.Windows.Forms.Label()
         Me.TextBox8 = New System.Windows.Forms.TextBox()
-        Me.TextBox9Caption = New System.Windows.Forms.Label()
-        Me.TextBox9 = New System.Windows.Forms.TextBox()
-        Me.Button1 = New System.Windows.Forms.Button()
-        Me.Button2 = New System.Windows.Forms.Button()
-        Me.OK_Button = New System.Windows.Forms.Button()
-        Me.Cancel_Button = New System.Windows.Forms.Button()
         Me.SuspendLayout()
-        '
-        'TextBox1Caption
-        '
-        Me.TextBox1Caption.Location = New System.Drawing.Point(12, 15)
-        Me.TextBox1Caption.Name = "TextBox1Caption"
-        Me.TextBox1Caption.Size = New System.Drawing.Size(150, 20)
-        Me.TextBox1Caption.Text = "Serial"
-        '
-        'TextBox1
-        '
-        Me.TextBox1.Location = New System.Drawing.Point(170, 12)
-        Me.TextBox1.Name = "TextBox1"
-        Me.TextBox1.ReadOnly = True
-        Me.TextBox1.Size = New System.Drawing.Size(275, 20)
-        Me.TextBox1.TabIndex = 0
-        Me.TextBox1.TabStop = False
-        '
-        'TextBox2Caption
-        '
-        Me.TextBox2Caption.Location = New System.Drawing.Point(12, 43)
-        Me.TextBox2Caption.Name = "TextBox2Caption"
-        Me.TextBox2Caption.Size = New System.Drawing.Size(150, 20)
-        Me.TextBox2Caption.Text = "Calibration date"
-        '
-        'TextBox2
-        '
-        Me.TextBox2.Location = New System.Drawing.Point(170, 40)
-        Me.TextBox2.Name = "TextBox2"
-        Me.TextBox2.ReadOnly = True
-        Me.TextBox2.Size = New System.Drawing.Size(275, 20)
-        Me.TextBox2.TabIndex = 1
-        Me.TextBox2.TabStop = False
-        '
-        'TextBox3Caption
-        '
-        Me.TextBox3Caption.Location = New System.Drawing.Point(12, 71)
-        Me.TextBox3Caption.Name = "TextBox3Caption"
-        Me.TextBox3Caption.Size = New System.Drawing.Size(150, 20)
-        Me.TextBox3Caption.Text = "Location"
-        '
-        'TextBox3
-        '
-        Me.TextBox3.Location = New System.Drawing.Point(170, 68)
-        Me.TextBox3.Name = "TextBox3"
-        Me.TextBox3.Size = New System.Drawing.Size(275, 20)
-        Me.TextBox3.TabIndex = 2
-        '
-        'TextBox4Caption
-        '
-        Me.TextBox4Caption.Location = New System.Drawing.Point(12, 99)
-        Me.TextBox4Caption.Name = "TextBox4Caption"
-        Me.TextBox4Caption.Size = New System.Drawing.Size(150, 20)
-        Me.TextBox4Caption.Text = "User string"
-        '
-        'TextBox4
-        '
-        Me.TextBox4.Location = New System.Drawing.Point(170, 96)
-        Me.TextBox4.Name = "TextBox4"
-        Me.TextBox4.Size = New System.Drawing.Size(275, 20)
-        Me.TextBox4.TabIndex = 3
         '
         'TextBox5Caption
         '
-        Me.TextBox5Caption.Location = New System.Drawing.Point(12, 127)
+        Me.TextBox5Caption.Location = New System.Drawing.Point(472, 15)
         Me.TextBox5Caption.Name = "TextBox5Caption"
         Me.TextBox5Caption.Size = New System.Drawing.Size(150, 20)
         Me.TextBox5Caption.Text = "Center X"
         '
         'TextBox5
         '
-        Me.TextBox5.Location = New System.Drawing.Point(170, 124)
+        Me.TextBox5.Location = New System.Drawing.Point(630, 12)
         Me.TextBox5.Name = "TextBox5"
         Me.TextBox5.Size = New System.Drawing.Size(80, 20)
-        Me.TextBox5.TabIndex = 4
+        Me.TextBox5.TabIndex = 20
         '
         'TextBox6Caption
         '
-        Me.TextBox6Caption.Location = New System.Drawing.Point(12, 155)
+        Me.TextBox6Caption.Location = New System.Drawing.Point(472, 43)
         Me.TextBox6Caption.Name = "TextBox6Caption"
         Me.TextBox6Caption.Size = New System.Drawing.Size(150, 20)
         Me.TextBox6Caption.Text = "Center Y"
         '
         'TextBox6
         '
-        Me.TextBox6.Location = New System.Drawing.Point(170, 152)
+        Me.TextBox6.Location = New System.Drawing.Point(630, 40)
         Me.TextBox6.Name = "TextBox6"
         Me.TextBox6.Size = New System.Drawing.Size(80, 20)
-        Me.TextBox6.TabIndex = 5
+        Me.TextBox6.TabIndex = 21
         '
         'TextBox7Caption
         '
-        Me.TextBox7Caption.Location = New System.Drawing.Point(12, 183)
+        Me.TextBox7Caption.Location = New System.Drawing.Point(472, 71)
         Me.TextBox7Caption.Name = "TextBox7Caption"
         Me.TextBox7Caption.Size = New System.Drawing.Size(150, 20)
         Me.TextBox7Caption.Text = "Level tolerance"
         '
         'TextBox7
         '
-        Me.TextBox7.Location = New System.Drawing.Point(170, 180)
+        Me.TextBox7.Location = New System.Drawing.Point(630, 68)
         Me.TextBox7.Name = "TextBox7"
         Me.TextBox7.Size = New System.Drawing.Size(80, 20)
-        Me.TextBox7.TabIndex = 6
+        Me.TextBox7.TabIndex = 22
         '
         'TextBox8Caption
         '
-        Me.TextBox8Caption.Location = New System.Drawing.Point(12, 211)
+        Me.TextBox8Caption.Location = New System.Drawing.Point(472, 99)
         Me.TextBox8Caption.Name = "TextBox8Caption"
         Me.TextBox8Caption.Size = New System.Drawing.Size(150, 20)
         Me.TextBox8Caption.Text = "Mount string"
         '
         'TextBox8
         '
-        Me.TextBox8.Location = New System.Drawing.Point(170, 208)
+        Me.TextBox8.Location = New System.Drawing.Point(630, 96)
         Me.TextBox8.MaxLength = 4
         Me.TextBox8.Name = "TextBox8"
         Me.TextBox8.Size = New System.Drawing.Size(80, 20)
-        Me.TextBox8.TabIndex = 7
-        '
-        'TextBox9Caption
-        '
-        Me.TextBox9Caption.Location = New System.Drawing.Point(12, 239)
-        Me.TextBox9Caption.Name = "TextBox9Caption"
-        Me.TextBox9Caption.Size = New System.Drawing.Size(150, 20)
-        Me.TextBox9Caption.Text = "Backup folder"
-        '
-        'TextBox9
-        '
-        Me.TextBox9.Location = New System.Drawing.Point(170, 236)
-        Me.TextBox9.Name = "TextBox9"
-        Me.TextBox9.Size = New System.Drawing.Size(275, 20)
-        Me.TextBox9.TabIndex = 8
-        '
-        'Button1
-        '
-        Me.Button1.Location = New System.Drawing.Point(12, 264)
-        Me.Button1.Name = "Button1"
-        Me.Button1.Size = New System.Drawing.Size(120, 25)
-        Me.Button1.TabIndex = 9
-        Me.Button1.Text = "Backup TEDS"
-        '
-        'Button2
-        '
-        Me.Button2.Location = New System.Drawing.Point(142, 297)
-        Me.Button2.Name = "Button2"
-        Me.Button2.Size = New System.Drawing.Size(120, 25)
-        Me.Button2.TabIndex = 10
-        Me.Button2.Text = "Restore TEDS"
-        '
-        'OK_Button
-        '
-        Me.OK_Button.Location = New System.Drawing.Point(268, 336)
-        Me.OK_Button.Name = "OK_Button"
-        Me.OK_Button.Size = New System.Drawing.Size(80, 25)
-        Me.OK_Button.TabIndex = 11
-        Me.OK_Button.Text = "OK"
-        '
-        'Cancel_Button
-        '
-        Me.Cancel_Button.DialogResult = System.Windows.Forms.DialogResult.Cancel
-        Me.Cancel_Button.Location = New System.Drawing.Point(358, 336)
-        Me.Cancel_Button.Name = "Cancel_Button"
-        Me.Cancel_Button.Size = New System.Drawing.Size(80, 25)
-        Me.Cancel_Button.TabIndex = 12
-        Me.Cancel_Button.Text = "Cancel"
+        Me.TextBox8.TabIndex = 23
         '
         'fTiltSetup
         '
-        Me.AcceptButton = Me.OK_Button
-        Me.CancelButton = Me.Cancel_Button
-        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
-        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
-        Me.ClientSize = New System.Drawing.Size(460, 376)
-        Me.Controls.Add(Me.TextBox1Caption)
-        Me.Controls.Add(Me.TextBox1)
-        Me.Controls.Add(Me.TextBox2Caption)
-        Me.Controls.Add(Me.TextBox2)
-        Me.Controls.Add(Me.TextBox3Caption)
-        Me.Controls.Add(Me.TextBox3)
-        Me.Controls.Add(Me.TextBox4Caption)
-        Me.Controls.Add(Me.TextBox4)
+        Me.ClientSize = New System.Drawing.Size(920, 264)
         Me.Controls.Add(Me.TextBox5Caption)
         Me.Controls.Add(Me.TextBox5)
         Me.Controls.Add(Me.TextBox6Caption)
@@ -230,31 +97,12 @@ Partial Class fTiltSetup
         Me.Controls.Add(Me.TextBox7)
         Me.Controls.Add(Me.TextBox8Caption)
         Me.Controls.Add(Me.TextBox8)
-        Me.Controls.Add(Me.TextBox9Caption)
-        Me.Controls.Add(Me.TextBox9)
-        Me.Controls.Add(Me.Button1)
-        Me.Controls.Add(Me.Button2)
-        Me.Controls.Add(Me.OK_Button)
-        Me.Controls.Add(Me.Cancel_Button)
-        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
-        Me.MaximizeBox = False
-        Me.MinimizeBox = False
         Me.Name = "fTiltSetup"
-        Me.ShowInTaskbar = False
-        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
         Me.Text = "Tilt Sensor Setup"
         Me.ResumeLayout(False)
         Me.PerformLayout()
 
     End Sub
-    Friend WithEvents TextBox1Caption As System.Windows.Forms.Label
-    Friend WithEvents TextBox1 As System.Windows.Forms.TextBox
-    Friend WithEvents TextBox2Caption As System.Windows.Forms.Label
-    Friend WithEvents TextBox2 As System.Windows.Forms.TextBox
-    Friend WithEvents TextBox3Caption As System.Windows.Forms.Label
-    Friend WithEvents TextBox3 As System.Windows.Forms.TextBox
-    Friend WithEvents TextBox4Caption As System.Windows.Forms.Label
-    Friend WithEvents TextBox4 As System.Windows.Forms.TextBox
     Friend WithEvents TextBox5Caption As System.Windows.Forms.Label
     Friend WithEvents TextBox5 As System.Windows.Forms.TextBox
     Friend WithEvents TextBox6Caption As System.Windows.Forms.Label
@@ -263,10 +111,4 @@ Partial Class fTiltSetup
     Friend WithEvents TextBox7 As System.Windows.Forms.TextBox
     Friend WithEvents TextBox8Caption As System.Windows.Forms.Label
     Friend WithEvents TextBox8 As System.Windows.Forms.TextBox
-    Friend WithEvents TextBox9Caption As System.Windows.Forms.Label
-    Friend WithEvents TextBox9 As System.Windows.Forms.TextBox
-    Friend WithEvents Button1 As System.Windows.Forms.Button
-    Friend WithEvents Button2 As System.Windows.Forms.Button
-    Friend WithEvents OK_Button As System.Windows.Forms.Button
-    Friend WithEvents Cancel_Button As System.Windows.Forms.Button
 End Class
