@@ -1,6 +1,5 @@
 ' Stand-in for the sensor bus interface and the sensors on it (there is no device here). It holds the
-' sensors of a data file and answers each bus query from their state, as ../../../shared/PROTOCOL.md
-' describes the queries the program sends.
+' sensors of a data file and answers each bus query the program sends from their state.
 
 ''' <summary>
 ''' The simulated bus: the sensors of a data file, read again when the file changes, and the
