@@ -23,12 +23,7 @@ Public Class LoggerTests
         End Function
 
         Private Sub Act() Handles Tick.Tick
-            For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-                If f.GetType().Name.Contains("MessageBox") Then
-                    Messages.Add(CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)))
-                    f.DialogResult = DialogResult.OK
-                End If
-            Next
+            SimBusRun.CloseMessageBoxes(Messages)
             Dim l1 = Dialog(Of fLoggerDisplay)("LoggerDisplay")
             Dim l4 = Dialog(Of fLogger04Display)("Logger04Display")
             If l1.Visible AndAlso Done.Contains("activate " & l1.GetType().Name) AndAlso l1.Button1.Enabled AndAlso Once("save 1401H") Then

@@ -70,6 +70,16 @@ Public Class SimBusRun
     End Function
 
     ''' <summary>
+    ''' Closes the open message boxes as the user does, keeping their texts.
+    ''' </summary>
+    Public Shared Sub CloseMessageBoxes(ByVal Messages As List(Of String))
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(m) m.GetType().Name.Contains("MessageBox")).ToArray()
+            Messages.Add(CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)))
+            f.DialogResult = DialogResult.OK
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Runs the message loop until Done is true or the time runs out.
     ''' </summary>
     Public Shared Function WaitFor(ByVal Done As Func(Of Boolean), Optional ByVal Ms As Integer = 20000) As Boolean

@@ -20,12 +20,7 @@ Public Class StartTests
         Next
         Dim messages As New List(Of String)
         Dim user As New Timer With {.Interval = 100, .Enabled = True}
-        AddHandler user.Tick, Sub()
-                                  For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(m) m.GetType().Name.Contains("MessageBox")).ToArray()
-                                      messages.Add(CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)))
-                                      f.DialogResult = DialogResult.OK
-                                  Next
-                              End Sub
+        AddHandler user.Tick, Sub() SimBusRun.CloseMessageBoxes(messages)
         Dim relocate = Sub() GetType(fTVmain).GetMethod("IniRelocation", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(TiltView.My.MyProject.Forms.fTVmain, Nothing)
         Try
             File.WriteAllText(old, "[TILTVIEW]" & vbCrLf & "ROOTDIR=D:\Old" & vbCrLf & "[BUBTOPLEFT]" & vbCrLf & "FRONT=10,20" & vbCrLf & "[BUBFORMSIZE]" & vbCrLf & "FRONT=300,200" & vbCrLf)
