@@ -251,7 +251,10 @@ Public Class clFtpClient
         hftp = InternetConnect(hinet, server + vbNullChar, INTERNET_DEFAULT_FTP_PORT, user + vbNullChar, password + vbNullChar, INTERNET_SERVICE_FTP, INTERNET_FLAG_PASSIVE, dwmycontext)
 
         ' test the handle
-        If hftp = 0 Then Throw New FtpException("[FTP02] connect failed")
+        If hftp = 0 Then
+            InternetCloseHandle(hinet)
+            Throw New FtpException("[FTP02] connect failed")
+        End If
 
         ' if still executing then we are connected
         mIsConnected = True

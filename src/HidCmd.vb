@@ -35,6 +35,8 @@ Public Class HidCmd
         Hid.OpenDevice(errs)
 
         If errs <> "" Then
+            ' Nothing stays registered for a device that did not open.
+            Hid.StopNotifications()
             IsOpen = False
         Else
             IsOpen = True

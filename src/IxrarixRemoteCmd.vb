@@ -204,6 +204,8 @@ Public Class Ixrarix1407RemoteCmd
         ' any reply with a status code sets u to 99 and ends the loop.
         Do
             u += 1
+            ' Each attempt reports only its own error.
+            errs = ""
             lenSend = UdpClient.Send(SendBytes, SendBytes.Length)
             ' The host waits 2000 ms longer than the bus timeout the device was given.
             Answer = Me.ReceiveUdpString(TimeoutMs + 2000)
@@ -277,7 +279,7 @@ Public Class Ixrarix1407RemoteCmd
 
         If (errs = "") Then
             ' The device answers "OK" at characters 8 and 9 of the reply.
-            If Not (scmd.Substring(8, 2) = "OK") Then
+            If scmd.Length < 10 OrElse Not (scmd.Substring(8, 2) = "OK") Then
                 errs = "Failed - NOT received final ok."
             End If
         Else
@@ -303,7 +305,7 @@ Public Class Ixrarix1407RemoteCmd
         SysCmd(scmd, scmd, errs)
 
         If (errs = "") Then
-            If Not (scmd.Substring(8, 2) = "OK") Then
+            If scmd.Length < 10 OrElse Not (scmd.Substring(8, 2) = "OK") Then
                 errs = "Failed - NOT received final ok."
             End If
         Else
@@ -373,31 +375,26 @@ Public Class Ixrarix1409RemoteCmd 'Ethernet(IPV4) RS232 Transparent Mode
     End Property
 
     Public Function ReceiveUdpString(Timeout As Integer) As String
-        Dim iResult As IAsyncResult = Nothing
         IsUdpPacketAvail = False
         ' VB "/" divides as Double and rounds on assignment, so 1000 ms gives 21 waits of 50
         ' ms.
         Dim cnt As Integer = (Timeout / 50) + 1
-        iResult = UdpClient.BeginReceive(AddressOf UdpReceiveCallback, Nothing)
 
         Do
             System.Threading.Thread.Sleep(50)
             cnt -= 1
             System.Windows.Forms.Application.DoEvents()
+            IsUdpPacketAvail = UdpClient.Available > 0
         Loop Until (IsUdpPacketAvail Or cnt = 0)
 
-        Dim receivedData As Byte() = UdpClient.EndReceive(iResult, RemoteEndPoint)
+        ' Only a datagram that has arrived is read, so a silent device gives "" after the timeout.
         If IsUdpPacketAvail Then
+            Dim receivedData As Byte() = UdpClient.Receive(RemoteEndPoint)
             Return Encoding.ASCII.GetString(receivedData)
         Else
             Return ""
         End If
     End Function
-
-    Private Sub UdpReceiveCallback(ByVal ar As IAsyncResult)
-        If ar Is Nothing Then Return
-        If ar.IsCompleted Then IsUdpPacketAvail = True
-    End Sub
 
     Public Function Receive(ByRef RecChars As String) As Integer Implements I1400ComPort.Receive
         Dim receivedData As Byte()
@@ -434,8 +431,9 @@ Public Class Ixrarix1409RemoteCmd 'Ethernet(IPV4) RS232 Transparent Mode
         Dim lenSend As Integer = UdpClient.Send(SendBytes, SendBytes.Length)
 
         Answer = Me.ReceiveUdpString(TimeoutMs)
-        ' The first 8 characters of the reply are a header; only the rest is handed back.
-        Answer = Answer.Substring(8)
+        ' The first 8 characters of the reply are a header; only the rest is handed back, and a
+        ' reply without it gives "".
+        If Answer.Length < 8 Then Answer = "" Else Answer = Answer.Substring(8)
         Answer = Answer.TrimEnd(New Char() {vbLf})
 
         Exit Sub
@@ -487,7 +485,7 @@ Public Class Ixrarix1409RemoteCmd 'Ethernet(IPV4) RS232 Transparent Mode
 
         If (errs = "") Then
             ' The device answers "OK" at characters 8 and 9 of the reply.
-            If Not (scmd.Substring(8, 2) = "OK") Then
+            If scmd.Length < 10 OrElse Not (scmd.Substring(8, 2) = "OK") Then
                 errs = "Failed - NOT received final ok."
             End If
         Else
@@ -513,7 +511,7 @@ Public Class Ixrarix1409RemoteCmd 'Ethernet(IPV4) RS232 Transparent Mode
 
         If (errs = "") Then
             ' The device answers "OK" at characters 8 and 9 of the reply.
-            If Not (scmd.Substring(8, 2) = "OK") Then
+            If scmd.Length < 10 OrElse Not (scmd.Substring(8, 2) = "OK") Then
                 errs = "Failed - NOT received final ok."
             End If
         Else

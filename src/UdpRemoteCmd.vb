@@ -51,7 +51,6 @@ Public Class UdpRemoteCmd
     End Function
 
     Function ReceiveUdpString(ByVal Timeout As Integer) As String
-        Dim ar As IAsyncResult = Nothing
         Dim tcounter As Integer
         Dim receiveBytes As Byte()
 
@@ -59,31 +58,23 @@ Public Class UdpRemoteCmd
         ' Timeout is in milliseconds and is polled in 50 ms steps. For example, 1000 gives 21
         ' polls, about 1050 ms.
         tcounter = CInt(Timeout / 50 + 1)
-        ar = UdpClient.BeginReceive(AddressOf UdpReceiveCallback, Nothing)
         Do
             Threading.Thread.Sleep(50)
             tcounter -= 1
             ' DoEvents lets the form handle messages while waiting, so UI event handlers can run
             ' before this function returns.
             System.Windows.Forms.Application.DoEvents()
+            IsUdpPacketAvail = UdpClient.Available > 0
         Loop Until IsUdpPacketAvail Or tcounter = 0
 
-        receiveBytes = UdpClient.EndReceive(ar, RemoteEndPoint)
+        ' Only a datagram that has arrived is read, so a silent device gives "" after the timeout.
         If IsUdpPacketAvail Then
+            receiveBytes = UdpClient.Receive(RemoteEndPoint)
             ReceiveUdpString = System.Text.Encoding.ASCII.GetString(receiveBytes)
         Else
             ReceiveUdpString = ""
         End If
     End Function
-
-    Private Sub UdpReceiveCallback(ByVal ar As IAsyncResult)
-        If ar Is Nothing Then Exit Sub
-        If ar.IsCompleted Then
-            ' Runs on a thread-pool thread and only raises the flag the wait loop polls. The bytes
-            ' themselves are fetched by EndReceive.
-            IsUdpPacketAvail = True
-        End If
-    End Sub
 
     Public Function Receive(ByRef RecChars As String) As Integer Implements I1400ComPort.Receive
         Dim receiveBytes As Byte()

@@ -123,8 +123,14 @@ Public Class clIXRARIX1400Bif
             If Not ComPort.Open("1538", "0016", errs) Then Throw New CommPortException(errs)
 
             ' Runs while CurrentComPort is still NONE, so no header is added and the echo is
-            ' stripped by query length. A timeout here throws TimeoutException out of Open.
-            QueryString("#Ai", ret, 500, False)
+            ' stripped by query length. A timeout here closes the device and throws
+            ' TimeoutException out of Open.
+            Try
+                QueryString("#Ai", ret, 500, False)
+            Catch
+                ComPort.Close(errs)
+                Throw
+            End Try
             CurrentComPort = tComPorts.HID
 
         ElseIf ComPortName = "IXRARIX1409" Then
@@ -207,11 +213,12 @@ Public Class clIXRARIX1400Bif
 
         ' Only COM1 and COM2 run the battery check before each query.
         If CurrentComPort = tComPorts.COM1 Or CurrentComPort = tComPorts.COM2 Then AkkuInterfaceEnsureOn()
-        ' A port that answers queries itself is used directly. Its errs are discarded and no
-        ' battery event is raised here.
+        ' A port that answers queries itself is used directly. Its errs are raised as
+        ' CommPortException, and no battery event is raised here.
         If ComPort.IsQuerySupported Then
             Dim errs = ""
             ComPort.Query(BusLine, Query, Answer, 2000, errs)
+            If errs <> "" Then Throw New CommPortException(errs)
         Else
             ' 2000 ms limit and one automatic resend after a timeout.
             QueryString(Query, Answer, 2000, True)
@@ -231,6 +238,7 @@ Public Class clIXRARIX1400Bif
         If ComPort.IsQuerySupported Then
             Dim errs As String = ""
             ComPort.Query(BusLine, Query, Answer, TimeoutMs, errs)
+            If errs <> "" Then Throw New CommPortException(errs)
         Else
             QueryString(Query, Answer, TimeoutMs, False)
             If FlagRaiseAkkuLowEvent Then
@@ -247,6 +255,7 @@ Public Class clIXRARIX1400Bif
         If ComPort.IsQuerySupported Then
             Dim errs As String = ""
             ComPort.Query(BusLine, Query, Answer, TimeoutMs, errs)
+            If errs <> "" Then Throw New CommPortException(errs)
         Else
             QueryString(Query, Answer, TimeoutMs, AutoRetry)
             If FlagRaiseAkkuLowEvent Then
@@ -308,13 +317,17 @@ Public Class clIXRARIX1400Bif
         UserCallback = Callback
 
         ' Discards input that arrived before the query so it cannot be taken as the answer.
-        ' IsPending is already set here, so if this read or the send throws, later queries fail
-        ' with PND01 until AbortQuery.
-        If ComPort.Receive(errstr) <> 0 Then Throw New CommPortException("[DRD01] Dummy read failed.")
+        ' If this read or the send throws, the query ends and IsPending is cleared again.
+        Try
+            If ComPort.Receive(errstr) <> 0 Then Throw New CommPortException("[DRD01] Dummy read failed.")
 
-        If Not Log Is Nothing Then Call Log("S: " & CurrentQuery)
+            If Not Log Is Nothing Then Call Log("S: " & CurrentQuery)
 
-        If Not ComPort.Send(UdpHeader & CurrentQuery, errs) Then Throw New CommPortException("[SND01] Send failed: " & errs)
+            If Not ComPort.Send(UdpHeader & CurrentQuery, errs) Then Throw New CommPortException("[SND01] Send failed: " & errs)
+        Catch
+            IsPending = False
+            Throw
+        End Try
         ' Counting starts at the send, and retries do not reset it. PollIntervall must be
         ' positive, because a Forms timer rejects an interval of 0 or less.
         TimeSinceQuerySended = 0
@@ -371,39 +384,43 @@ Public Class clIXRARIX1400Bif
 
         Dim t0 As Date
         Dim Elapsed As TimeSpan
-        Do
-            ' An exception thrown inside this loop leaves IsPending True.
-            IsPending = True
-            ReceivedBusChars = ""
-            CurrentQuery = Query
-            Tries -= 1
-
-            ' Reads before sending so leftover input is consumed. Only a failure counts, and a
-            ' partial line read here stays in ReceivedBusChars.
-            status = ReceiveAnswer()
-            If status = eBifStatus.failed Then Throw New CommPortException("[RCV01] Receive error: " & LastWin32ErrorCode.ToString())
-
-            If Not Log Is Nothing Then Call Log("S: " & CurrentQuery)
-
-            If Not ComPort.Send(UdpHeader & CurrentQuery, errs) Then Throw New CommPortException("[SND01] Send failed: " & errs)
-
-            t0 = Now
-            Elapsed = TimeSpan.Zero
-            IsReceived = False
+        ' An exception thrown inside this loop ends the query, so it clears IsPending too.
+        Try
             Do
-                Select Case ReceiveAnswer()
-                    Case eBifStatus.success
-                        Answer = QueryStringAnswer
-                        IsReceived = True
-                    Case eBifStatus.pending
-                        System.Threading.Thread.Sleep(1)
-                        Elapsed = Now.Subtract(t0)
-                    Case eBifStatus.failed
-                        Throw New CommPortException("[RCV01] Receive error: " & LastWin32ErrorCode.ToString())
-                End Select
-            Loop Until (Elapsed.TotalMilliseconds > TimeoutMs Or IsReceived)
+                IsPending = True
+                ReceivedBusChars = ""
+                CurrentQuery = Query
+                Tries -= 1
+
+                ' Reads before sending so leftover input is consumed. Only a failure counts, and a
+                ' partial line read here stays in ReceivedBusChars.
+                status = ReceiveAnswer()
+                If status = eBifStatus.failed Then Throw New CommPortException("[RCV01] Receive error: " & LastWin32ErrorCode.ToString())
+
+                If Not Log Is Nothing Then Call Log("S: " & CurrentQuery)
+
+                If Not ComPort.Send(UdpHeader & CurrentQuery, errs) Then Throw New CommPortException("[SND01] Send failed: " & errs)
+
+                t0 = Now
+                Elapsed = TimeSpan.Zero
+                IsReceived = False
+                Do
+                    Select Case ReceiveAnswer()
+                        Case eBifStatus.success
+                            Answer = QueryStringAnswer
+                            IsReceived = True
+                        Case eBifStatus.pending
+                            System.Threading.Thread.Sleep(1)
+                            Elapsed = Now.Subtract(t0)
+                        Case eBifStatus.failed
+                            Throw New CommPortException("[RCV01] Receive error: " & LastWin32ErrorCode.ToString())
+                    End Select
+                Loop Until (Elapsed.TotalMilliseconds > TimeoutMs Or IsReceived)
+                IsPending = False
+            Loop While (Tries > 0 And Not IsReceived)
+        Finally
             IsPending = False
-        Loop While (Tries > 0 And Not IsReceived)
+        End Try
 
         ' The partial text shows how far the answer got.
         If Not IsReceived Then Throw New TimeoutException("[TMO01] Timeout: " & ReceivedBusChars)

@@ -247,13 +247,13 @@ Public Class clIXRARIX1400Core
         ''Check if a Sensor with the given Address is present.
         '' Param 1: AdrChar - the target address of the sensor to query
         '' Param 2: Answer - the Bif's response
-        '' Param 3: Timeout - t.b.d.
+        '' Param 3: Timeout - in ms
         '' Returns True if sensor answer has minimum length of 8
         Dim SensorPresent As Boolean
         Answer = ""
         Try
             ' Any exception from the query ends the function with its default value, False.
-            Bif.Query("  #" & AdrChar & "i", Answer, 300, False)
+            Bif.Query("  #" & AdrChar & "i", Answer, Timeout, False)
         Catch ex As Exception
             SensorPresent = False
             Exit Function
@@ -467,7 +467,7 @@ Public Class clIXRARIX1400Core
     End Sub
 
     Public Sub BeginBeltMeasurementCycles()
-        TvStatus = eTvStatus.TiltMeasure
+        TvStatus = eTvStatus.BeltTensionMeas
         For Each sc In ScannedSensors
             If TypeOf (sc.Sensor) Is clIXRARIX1403 Then
                 If Not sc.Sensor.IsTedsValid Then
