@@ -209,12 +209,12 @@ Inherits clIXRARIXTiltSensor
     WriteSensInt(SensAdr, cAVGTOLtag, CShort(tmp))
 
   'Offset Tilt A
-    WriteSensInt(SensAdr, cCALOFSatag, CShort(Teds1401AT.CalOfsA))
-    WriteSensInt(SensAdr, cCALSKLatag, CShort(Teds1401AT.CalSclA))
+    WriteSensInt(SensAdr, cCALOFSatag, CShort(Teds1401AT.CalOfsA - If(Teds1401AT.CalOfsA >= 32768, 65536, 0)))
+    WriteSensInt(SensAdr, cCALSKLatag, CShort(Teds1401AT.CalSclA - If(Teds1401AT.CalSclA >= 32768, 65536, 0)))
     WriteSensInt(SensAdr, cCALALGatag, Teds1401AT.CalAlgA)
   'Offset Tilt B
-    WriteSensInt(SensAdr, cCALOFSbtag, CShort(Teds1401AT.CalOfsB))
-    WriteSensInt(SensAdr, cCALSKLbtag, CShort(Teds1401AT.CalSclB))
+    WriteSensInt(SensAdr, cCALOFSbtag, CShort(Teds1401AT.CalOfsB - If(Teds1401AT.CalOfsB >= 32768, 65536, 0)))
+    WriteSensInt(SensAdr, cCALSKLbtag, CShort(Teds1401AT.CalSclB - If(Teds1401AT.CalSclB >= 32768, 65536, 0)))
     WriteSensInt(SensAdr, cCALALGbtag, Teds1401AT.CalAlgB)
     'Temperature offset
     WriteSensInt(SensAdr, cTMPOFStag, Teds1401AT.TmprOfs)
@@ -464,7 +464,7 @@ Inherits clIXRARIXTiltSensor
 
     Bif.Query("#" + CStr(BaseTeds.MyAdr) + "c", Answer, 2000)
 
-    If (Not Answer.Substring(4, 1) = " ") Or (Not Answer.Substring(9, 1) = " ") Or (Not Answer.Length = 14) Then
+    If (Not Answer.Length = 14) OrElse (Not Answer.Substring(4, 1) = " ") OrElse (Not Answer.Substring(9, 1) = " ") Then
       Throw New IXRARIX1400Exception("[RRV02] Answer format error: " & Answer)
     End If
 
@@ -558,12 +558,12 @@ Inherits clIXRARIXTiltSensor
 
   'First TEDS Part
 
-    s += Teds1401AT.CalOfsA.ToString("X04")
-    s += Teds1401AT.CalSclA.ToString("X04")
+    s += (Teds1401AT.CalOfsA And &HFFFF).ToString("X04")
+    s += (Teds1401AT.CalSclA And &HFFFF).ToString("X04")
     s += Teds1401AT.CalAlgA.ToString("X04")
 
-    s += Teds1401AT.CalOfsB.ToString("X04")
-    s += Teds1401AT.CalSclB.ToString("X04")
+    s += (Teds1401AT.CalOfsB And &HFFFF).ToString("X04")
+    s += (Teds1401AT.CalSclB And &HFFFF).ToString("X04")
     s += Teds1401AT.CalAlgB.ToString("X04")
 
     s += Teds1401AT.TmprOfs.ToString("X04")
@@ -644,29 +644,31 @@ Inherits clIXRARIXTiltSensor
       kg = 636 '0.1µrad
     End If
 
+    ' The inverse of TiltMeasurement: character 2 of the mount string gives the sign of X and
+    ' character 1 that of Y.
     If (CStr(Teds1401AT.MountStr.Chars(3)) = "L") Then
-      If (CStr(Teds1401AT.MountStr.Chars(1)) = "-") Then
+      If (CStr(Teds1401AT.MountStr.Chars(2)) = "-") Then
         TiB = -10.0F * (TiltByX) + Teds1401AT.MountOfsB
       Else
         TiB = +10.0F * (TiltByX) + Teds1401AT.MountOfsB
       End If
 
-      If (CStr(Teds1401AT.MountStr.Chars(0)) = "-") Then  'Changed X and Y
+      If (CStr(Teds1401AT.MountStr.Chars(1)) = "-") Then  'Changed X and Y
             TiA = +10.0F * (TiltByY) + Teds1401AT.MountOfsA
       Else
             TiA = -10.0F * (TiltByY) + Teds1401AT.MountOfsA
       End If
     Else
-        If (CStr(Teds1401AT.MountStr.Chars(1)) = "-") Then
-            TiA = -10.0F * (TiltByX) + Teds1401AT.MountOfsA
-        Else
+        If (CStr(Teds1401AT.MountStr.Chars(2)) = "-") Then
             TiA = +10.0F * (TiltByX) + Teds1401AT.MountOfsA
+        Else
+            TiA = -10.0F * (TiltByX) + Teds1401AT.MountOfsA
         End If
 
-        If (CStr(Teds1401AT.MountStr.Chars(0)) = "-") Then
-            TiB = +10.0F * (TiltByY) + Teds1401AT.MountOfsB
-        Else
+        If (CStr(Teds1401AT.MountStr.Chars(1)) = "-") Then
             TiB = -10.0F * (TiltByY) + Teds1401AT.MountOfsB
+        Else
+            TiB = +10.0F * (TiltByY) + Teds1401AT.MountOfsB
         End If
     End If
 

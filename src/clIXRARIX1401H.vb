@@ -279,7 +279,7 @@ Public Class clIXRARIX1401H
         ' The location starts at index 36 and must be at least one character long. IndexOf returns
         ' -1 when the second ":" is missing, and that fails the check.
         If loc1 < 37 Then Throw New IXRARIX1400Exception("[PTST03] Teds format error: " & s)
-        BaseTeds.Location = s.Substring(36, loc1 - 36)
+        BaseTeds.Location = s.Substring(36, loc1 - 36).TrimEnd(" "c)
         loc2 = s.IndexOf(":", loc1 + 1)
         If loc2 < loc1 Then Throw New IXRARIX1400Exception("[PTST04] Teds format error: " & s)
         Try
@@ -405,8 +405,8 @@ Public Class clIXRARIX1401H
         Result = Result & Temp5.ToString("X2")
         Result = Result & Temp.ToString("X2")
         ' Ende statisch
-        BaseTeds.Location.PadRight(8)
-        Result = Result & BaseTeds.Location
+        ' An empty location still leaves characters before the first ":", as the parser needs.
+        Result = Result & BaseTeds.Location.PadRight(8)
         Result = Result & ":"
         Result = Result & BaseTeds.CalDate.ToString("yyyy-MM-dd")
         Result = Result & ":"
@@ -615,15 +615,15 @@ Public Class clIXRARIX1401H
     End Sub
 
     Private Function CleanBadChars(ByVal s As String) As String
-        s.Replace("<", "$")
-        s.Replace(">", "$")
-        s.Replace(":", "$")
-        s.Replace("""", "$")
-        s.Replace("/", "$")
-        s.Replace("\", "$")
-        s.Replace("|", "$")
-        s.Replace("?", "$")
-        s.Replace("*", "$")
+        s = s.Replace("<", "$")
+        s = s.Replace(">", "$")
+        s = s.Replace(":", "$")
+        s = s.Replace("""", "$")
+        s = s.Replace("/", "$")
+        s = s.Replace("\", "$")
+        s = s.Replace("|", "$")
+        s = s.Replace("?", "$")
+        s = s.Replace("*", "$")
         Return s
     End Function
 
@@ -634,7 +634,8 @@ Public Class clIXRARIX1401H
         Dim tempSpan As TimeSpan
         Dim sw As StreamWriter
 
-        FullRootPath = CleanBadChars(RootPath)
+        ' RootPath is the data folder's own path; only the names below it are cleaned.
+        FullRootPath = RootPath
         If Not FullRootPath.EndsWith(Path.DirectorySeparatorChar) Then
             FullRootPath = FullRootPath & Path.DirectorySeparatorChar
         End If
@@ -715,7 +716,6 @@ Public Class clIXRARIX1401H
             NullChannelCnt = 3
         End If
 
-        RootPath = CleanBadChars(RootPath)
         TestName = CleanBadChars(TestName)
         LocationIdentifier = CleanBadChars(LocationIdentifier)
         BaseTeds.Location = CleanBadChars(BaseTeds.Location)
@@ -763,7 +763,7 @@ Public Class clIXRARIX1401H
                 End If
             Next
             If newChan Then
-                If MsgBox("Overwrite existing ISO files?", MsgBoxStyle.OkCancel Or MsgBoxStyle.Critical Or MsgBoxStyle.Question, "Write ISO data") = MsgBoxResult.Cancel Then Return False
+                If MsgBox("Overwrite existing ISO files?", MsgBoxStyle.OkCancel Or MsgBoxStyle.Question, "Write ISO data") = MsgBoxResult.Cancel Then Return False
             End If
         Else
             System.IO.Directory.CreateDirectory(OutPath)
@@ -894,12 +894,15 @@ Public Class clIXRARIX1401H
 
         Dim TempLine As String
 
-        For i = 0 To CntChan - 1
-            TempLine = FileIn.ReadLine
-            ChannelList(i).ChannelCode = TempLine.Substring(29)
-            ChannelList(i).ChannelNumber = Integer.Parse(TempLine.Substring(16, 3))
-        Next
-        FileIn.Close()
+        Try
+            For i = 0 To CntChan - 1
+                TempLine = FileIn.ReadLine
+                ChannelList(i).ChannelCode = TempLine.Substring(29)
+                ChannelList(i).ChannelNumber = Integer.Parse(TempLine.Substring(16, 3))
+            Next
+        Finally
+            FileIn.Close()
+        End Try
         Return CntChan
     End Function
 End Class

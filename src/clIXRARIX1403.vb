@@ -26,10 +26,11 @@ Public Class clIXRARIX1403
         ' be exactly 55 characters.
         ParseTedsFromString("!" & s)
         ' The byte sums of all fields, ChkSum included, must total 0 mod 256. IsTedsValid is
-        ' only set on success; on a mismatch the parsed values stay loaded.
+        ' only set on success; on a mismatch the parsed values stay loaded but count as invalid.
         If CalcTedsChecksum = 0 Then
             IsTedsValid = True
         Else
+            IsTedsValid = False
             MsgBox("The TEDS is corrupted," & vbCrLf &
                    "please store new values.", vbExclamation Or vbOKOnly Or vbDefaultButton1,
                    "TEDS-Error")

@@ -175,10 +175,10 @@ Public Class clIXRARIX1404
         ' The identity reply starts with "1404" and ends with the revision character. A
         ' 10-character reply marks a five-character serial, and a 9-character reply a
         ' four-character one.
-        If (ans.Length = 10) And (ans.Substring(0, 4) = "1404") Then
+        If (ans.Length = 10) AndAlso (ans.Substring(0, 4) = "1404") Then
             Me.IsFiveCharSerial = True
             Me.Teds1404.TedsRevision = ans.Substring(9, 1)
-        ElseIf (ans.Length = 9) And (ans.Substring(0, 4) = "1404") Then
+        ElseIf (ans.Length = 9) AndAlso (ans.Substring(0, 4) = "1404") Then
             Me.IsFiveCharSerial = False
             Me.Teds1404.TedsRevision = ans.Substring(8, 1)
         Else
@@ -394,9 +394,9 @@ Public Class clIXRARIX1404
         ' A "1" in the header marks a five-character serial.
         If BaseTeds.Serial.Length = 5 Then ter = "1"
         ' ReadTedsFromString takes the generation from one character and the flag from the next.
-        ' This header keeps that layout only while mGeneration is 0-9, which ReadLoggerDetails
-        ' ensures after a device read.
-        Dim TbkFirstLine = "§" & mGeneration.ToString() & ter
+        ' mGeneration is 0-9 after a device read (ReadLoggerDetails); before one, or after
+        ' ClearTeds, the generation of the file read last stands in its place.
+        Dim TbkFirstLine = "§" & If(mGeneration = &HFF, TedsAimedGeneration, mGeneration).ToString() & ter
 
         Try
             Dim finalString = TbkFirstLine + TedsToString()
@@ -1741,6 +1741,7 @@ Public Class clIXRARIX1404
         ' The two base bytes, every step character and the check byte must sum to 0 modulo 256.
         sum += Integer.Parse(recstr.Substring(recstr.Length - 2, 2), System.Globalization.NumberStyles.AllowHexSpecifier)
         If sum Mod 256 = 0 Then
+            MyBase.ReadoutInfo.DecodeStatus = clIXRARIXLogger.eDecodeStatus.DecodeOk
             Return rh
         Else
             LogFeeder.Invoke(2, "", "*** Checksum-Error")
@@ -2043,7 +2044,7 @@ Public Class clIXRARIX1404
 
         ' One point more than the number of whole intervals in the span: 3600 s at 60 s gives 61
         ' points. The count is capped at the buffer size for the logged sensor set.
-        MyBase.ReadoutInfo.DataPointsRequested = (SecondsRequested / MyBase.LogIntervalSeconds) + 1
+        MyBase.ReadoutInfo.DataPointsRequested = (SecondsRequested \ MyBase.LogIntervalSeconds) + 1
         If MyBase.ReadoutInfo.DataPointsRequested > pointsExpected Then
             MyBase.ReadoutInfo.DataPointsRequested = pointsExpected
         End If
@@ -2885,7 +2886,7 @@ Public Class clIXRARIX1404
         ' units; a 10-degree step spanning 38.5 ohms gives 0.
         presult = ((T1 - T2) / (preadout1 - preadout2) * PtAlpha - 1) * 1024
         ScaleCorrection = CInt(presult)
-        presult = 80 * (T1 - preadout1 * (1 + ScaleCorrection / 1024) / PtAlpha)
+        presult = 10 * (T1 - preadout1 * (1 + ScaleCorrection / 1024) / PtAlpha)
         Offset = CInt(presult)
     End Sub
 

@@ -296,15 +296,15 @@ Public MustInherit Class clIXRARIXLogger
 
     Private Function CleanBadChars(ByVal s As String) As String
         'replace all other bad windows chars
-        s.Replace("<", "$")
-        s.Replace(">", "$")
-        s.Replace(":", "$")
-        s.Replace("""", "$")
-        s.Replace("/", "$")
-        s.Replace("\", "$")
-        s.Replace("|", "$")
-        s.Replace("?", "$")
-        s.Replace("*", "$")
+        s = s.Replace("<", "$")
+        s = s.Replace(">", "$")
+        s = s.Replace(":", "$")
+        s = s.Replace("""", "$")
+        s = s.Replace("/", "$")
+        s = s.Replace("\", "$")
+        s = s.Replace("|", "$")
+        s = s.Replace("?", "$")
+        s = s.Replace("*", "$")
         Return s
     End Function
 
@@ -319,7 +319,8 @@ Public MustInherit Class clIXRARIXLogger
         Dim t1 As TimeSpan
         Dim FolderPath As String
         Dim sw As StreamWriter
-        FolderPath = CleanBadChars(RootPath)
+        ' RootPath is the data folder's own path; only the names below it are cleaned.
+        FolderPath = RootPath
         ' The separator is added only when it is missing, so the path never gets a doubled
         ' separator.
         If Not FolderPath.EndsWith(Path.DirectorySeparatorChar) Then FolderPath = FolderPath + Path.DirectorySeparatorChar
@@ -449,7 +450,6 @@ Public MustInherit Class clIXRARIXLogger
 
         ' With no completed series the count is 0 and this gives an empty array.
         ReDim ChannelsToWrite(0 To AvailableSensorChannels - 1)
-        RootPath = CleanBadChars(RootPath)
         TestName = CleanBadChars(TestName)
         LocationIdentifier = CleanBadChars(LocationIdentifier)
         BaseTeds.Location = CleanBadChars(BaseTeds.Location)
@@ -513,7 +513,7 @@ Public MustInherit Class clIXRARIXLogger
             Next
             If OverwriteChannel = True Then
                 ' A single prompt covers all matching channels.
-                If MsgBox(msg, CType(MsgBoxStyle.OkCancel Or MsgBoxStyle.Critical Or MsgBoxStyle.Question, MsgBoxStyle), "Write ISO data") = vbCancel Then
+                If MsgBox(msg, CType(MsgBoxStyle.OkCancel Or MsgBoxStyle.Question, MsgBoxStyle), "Write ISO data") = vbCancel Then
                     Return False
                 End If
             End If
@@ -689,14 +689,17 @@ Public MustInherit Class clIXRARIXLogger
             Return ChannelsFound
         End Try
 
-        ' This loop is outside the Try block, so a short or malformed entry line throws to the
-        ' caller.
-        For i = 0 To ChannelsFound - 1
-            IsoEntry = sr.ReadLine
-            ChannelList(i).ChannelCode = IsoEntry.Substring(29)
-            ChannelList(i).ChannelNumber = Integer.Parse(IsoEntry.Substring(16, 3))
-        Next
-        sr.Close()
+        ' This loop is outside the Try block above, so a short or malformed entry line throws to
+        ' the caller, after the file is closed.
+        Try
+            For i = 0 To ChannelsFound - 1
+                IsoEntry = sr.ReadLine
+                ChannelList(i).ChannelCode = IsoEntry.Substring(29)
+                ChannelList(i).ChannelNumber = Integer.Parse(IsoEntry.Substring(16, 3))
+            Next
+        Finally
+            sr.Close()
+        End Try
         Return ChannelsFound
     End Function
 End Class
