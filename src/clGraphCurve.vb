@@ -60,6 +60,7 @@ Public Class clGraphCurve
             ' Clone is needed because TransformMatrix returns the axis's own reused matrix, which
             ' Multiply would otherwise change. The combined matrix maps (x, y) to (Xpx(0) + xscale
             ' * x, Ypx(0) - yscale * y).
+            If m IsNot Nothing Then m.Dispose()
             m = XAxis.TransformMatrix().Clone()
             m.Multiply(YAxis.TransformMatrix())
 

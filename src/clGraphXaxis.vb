@@ -227,8 +227,8 @@ Public Class clGraphXaxis
         TickWidth = AxFont.Height 
         ut = CSng(TickWidth * 0.5)
 
-        ' Draws NumMainDivs + 1 labelled ticks including both limits. A NumMainDivs of 0 divides
-        ' by zero here.
+        ' Draws NumMainDivs + 1 labelled ticks including both limits. The settings dialog keeps
+        ' NumMainDivs at 1 or more, which this division needs.
         For i = 0 To NumMainDivs
             xval = lMinVal + (i * (lMaxVal - lMinVal)) / (NumMainDivs)
             ix = Xpx(xval)
@@ -253,12 +253,15 @@ Public Class clGraphXaxis
         SettingsDialog.TextBox1.Text = MinVal
         SettingsDialog.TextBox2.Text = MaxVal
         SettingsDialog.TextBox3.Text = NumMainDivs
-        If SettingsDialog.ShowDialog() = DialogResult.OK Then
-            ' Single.Parse uses the current culture and throws on text it cannot read. Cancel
-            ' leaves all values unchanged.
-            MinVal = Single.Parse(SettingsDialog.TextBox1.Text)
-            MaxVal = Single.Parse(SettingsDialog.TextBox2.Text)
-            NumMainDivs = Integer.Parse(SettingsDialog.TextBox3.Text)
+        Dim mn, mx As Single
+        Dim nd As Integer
+        ' The numbers are read in the current culture. Text that does not read as a number, or
+        ' fewer than one division, leaves all values unchanged, as Cancel does.
+        If SettingsDialog.ShowDialog() = DialogResult.OK AndAlso Single.TryParse(SettingsDialog.TextBox1.Text, mn) AndAlso
+           Single.TryParse(SettingsDialog.TextBox2.Text, mx) AndAlso Integer.TryParse(SettingsDialog.TextBox3.Text, nd) AndAlso nd > 0 Then
+            MinVal = mn
+            MaxVal = mx
+            NumMainDivs = nd
         End If
     End Sub
 

@@ -185,7 +185,7 @@ Public Class clGraphYaxis
         Dim TickWidth As Single
         Dim ut As Single
         Dim yval, ysubval As Double
-        Dim iy As Integer
+        Dim iy, isub As Integer
         Dim ls, tstr As String
         Dim rotmx As GraphicsContainer
         Dim sz As SizeF
@@ -223,9 +223,9 @@ Public Class clGraphYaxis
                 ' They are skipped after the last main tick.
                 For k = 1 To NumSubDivs - 1
                     ysubval = yval + k * (lMaxVal - lMinVal) / NumMainDivs / NumSubDivs
-                    iy = Ypx(ysubval)
-                    grf.DrawLine(GridPen, AxisBotLeft.X - ut, iy, AxisBotLeft.X, iy)
-                    If ShowGrid Then grf.DrawLine(GridPen, lGridRect.Left, iy, lGridRect.Right, iy)
+                    isub = Ypx(ysubval)
+                    grf.DrawLine(GridPen, AxisBotLeft.X - ut, isub, AxisBotLeft.X, isub)
+                    If ShowGrid Then grf.DrawLine(GridPen, lGridRect.Left, isub, lGridRect.Right, isub)
                 Next
             End If
 
@@ -257,12 +257,15 @@ Public Class clGraphYaxis
         SettingsDialog.TextBox1.Text = MinVal
         SettingsDialog.TextBox2.Text = MaxVal
         SettingsDialog.TextBox3.Text = NumMainDivs
-        If SettingsDialog.ShowDialog() = DialogResult.OK Then
-            ' Same rules as the X axis dialog: current-culture parsing, an exception on unreadable
-            ' text, and no change on Cancel.
-            MinVal = Single.Parse(SettingsDialog.TextBox1.Text)
-            MaxVal = Single.Parse(SettingsDialog.TextBox2.Text)
-            NumMainDivs = Integer.Parse(SettingsDialog.TextBox3.Text)
+        Dim mn, mx As Single
+        Dim nd As Integer
+        ' Same rules as the X axis dialog: current-culture parsing, and no change on Cancel, on
+        ' unreadable text or on fewer than one division.
+        If SettingsDialog.ShowDialog() = DialogResult.OK AndAlso Single.TryParse(SettingsDialog.TextBox1.Text, mn) AndAlso
+           Single.TryParse(SettingsDialog.TextBox2.Text, mx) AndAlso Integer.TryParse(SettingsDialog.TextBox3.Text, nd) AndAlso nd > 0 Then
+            MinVal = mn
+            MaxVal = mx
+            NumMainDivs = nd
         End If
     End Sub
 

@@ -120,9 +120,9 @@ Public Class clXYGraph
         If NumYAxis = 1 Then 'erste Y-Achse, zeichne Gitternetz
             YAxis(NumYAxis - 1).ShowGrid = True
         Else    ' weitere Y-Achse, verschiebe links und zeichne kein Gitter
-            ' Shifts the axis baseline left by the previous axis's AxisRect width of 3.5 font
-            ' heights. With a font height of 12 px that is 42 px.
-            YAxis(NumYAxis - 1).AxisBotLeft.X -= YAxis(NumYAxis - 2).AxisRect.Width
+            ' Shifts the axis baseline left of the previous axis's baseline by its AxisRect width
+            ' of 3.5 font heights. With a font height of 12 px that is 42 px per axis.
+            YAxis(NumYAxis - 1).AxisBotLeft.X = YAxis(NumYAxis - 2).AxisBotLeft.X - YAxis(NumYAxis - 2).AxisRect.Width
             YAxis(NumYAxis - 1).ShowGrid = False
         End If
         YAxis(NumYAxis - 1).UnitStr = UnitStr
@@ -185,7 +185,10 @@ Public Class clXYGraph
         gr = New Rectangle(LayoutRect.Left + 70, LayoutRect.Top + 25, LayoutRect.Width - 90, LayoutRect.Height - 80)
         lr = New Rectangle(gr.Left, gr.Bottom + 30, gr.Width, 30)
         tr = New Rectangle(gr.Left, LayoutRect.Top, gr.Width, 30)
-        ' Font sizes are given in pixels, like the margins above.
+        ' Font sizes are given in pixels, like the margins above. The fonts of the previous
+        ' layout are replaced in every axis below, so they are released here.
+        If lAxisFont IsNot Nothing Then lAxisFont.Dispose()
+        If lTitleFont IsNot Nothing Then lTitleFont.Dispose()
         aFont = New Font("arial", 10, FontStyle.Regular, GraphicsUnit.Pixel)
         taFont = New Font("arial", 16, FontStyle.Bold, GraphicsUnit.Pixel)
         Layout(LayoutRect, gr, lr, tr, aFont, taFont)
@@ -218,7 +221,7 @@ Public Class clXYGraph
             YAxis(i).AxFont = lAxisFont
             YAxis(i).AxisBotLeft = New Point(lGridRect.Left, lGridRect.Bottom)
             If i > 0 Then
-                YAxis(i).AxisBotLeft.X -= YAxis(i - 1).AxisRect.Width
+                YAxis(i).AxisBotLeft.X = YAxis(i - 1).AxisBotLeft.X - YAxis(i - 1).AxisRect.Width
             End If
         Next
     End Sub
@@ -291,6 +294,7 @@ Public Class clXYGraph
         Dim i As Integer
         ' The X axis area lies below the grid, the Y axis areas to its left. Nothing here repaints
         ' after the dialog, so new limits only show once the control is redrawn.
+        If Not Visible Then Exit Sub
         If XAxis.AxisRect.Contains(mousepos) Then
             XAxis.ShowSettingsDialog()
         Else
