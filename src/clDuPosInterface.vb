@@ -38,9 +38,10 @@ Public Class clDuPosInterface
         ' This default is kept when the services file is missing, has no tiltview line, or the
         ' port does not parse, because every exception is swallowed.
         Dim PortNum As Integer = 1499
+        Dim fs As System.IO.StreamReader = Nothing
         'entry e.g. title tiltview 1499/tcp
         Try
-            Dim fs As New System.IO.StreamReader("c:\Windows\system32\drivers\etc\services.")
+            fs = New System.IO.StreamReader("c:\Windows\system32\drivers\etc\services.")
             Dim aLine As String
             Dim Pidx As Integer
             Do
@@ -60,8 +61,9 @@ Public Class clDuPosInterface
                     End If
                 End If
             Loop Until aLine Is Nothing
-            fs.Close()
         Catch e As Exception
+        Finally
+            If fs IsNot Nothing Then fs.Close()
         End Try
         Return PortNum
     End Function
@@ -120,6 +122,13 @@ Public Class clDuPosInterface
     ''' returns the frame's command code, copies the payload into params and sets its length in len.
     ''' </summary>
     Public Function AcceptCmd(ByRef params() As Byte, ByRef len As Integer) As Integer
+        ' A socket that reads as ready with no byte to read has been closed by the client; the
+        ' server then accepts the next one.
+        If IsClientConnected AndAlso DuPosClient.Client.Poll(0, System.Net.Sockets.SelectMode.SelectRead) AndAlso DuPosClient.Available = 0 Then
+            DuPosClient.Close()
+            IsClientConnected = False
+            RecIdx = 0
+        End If
         If IsClientConnected Then
             AcceptCmd = 0
             ' Reads only bytes that have already arrived, so the call never waits on the socket.

@@ -166,7 +166,7 @@ Public Class clLoadCellList
                                 ' item, entries left from an earlier read are overwritten or cut
                                 ' off.
                                 ReDim Preserve mItems(i - 1)
-                                mItems(i - 1).Name = sa(0)
+                                mItems(i - 1).Name = sa(0).Trim()
                                 mItems(i - 1).Sensitivity = d
                             Catch ex As Exception
                             End Try
@@ -212,21 +212,25 @@ Public Class clLoadCellList
                    vbExclamation + vbOKOnly, Nothing)
             Exit Sub
         End Try
-        s = ""
-        ' Written as "Center/Tol = 50/5, 75/5", the form that ParseCenterTolStr reads back; CInt
-        ' accepts the space after each comma.
-        s &= Setpoints(0).Center.ToString & "/" & Setpoints(0).Tolerance.ToString
-        For i = 1 To Setpoints.Length - 1
-            s &= ", "
-            s &= Setpoints(i).Center.ToString & "/" & Setpoints(i).Tolerance.ToString
-        Next
-        wr.WriteLine("Center/Tol = " & s)
-        For i = 0 To mItems.Length - 1
-            ' Saved with three decimals and '.', e.g. 2.5 as "2.500". Names must not contain ';'
-            ' or '=', because ReadFromIni splits on them.
-            wr.WriteLine(mItems(i).Name & " = " & mItems(i).Sensitivity.ToString("F03", nfi))
-        Next
-        wr.Close()
+        ' The file is closed also when a write fails, e.g. without setpoints.
+        Try
+            s = ""
+            ' Written as "Center/Tol = 50/5, 75/5", the form that ParseCenterTolStr reads back; CInt
+            ' accepts the space after each comma.
+            s &= Setpoints(0).Center.ToString & "/" & Setpoints(0).Tolerance.ToString
+            For i = 1 To Setpoints.Length - 1
+                s &= ", "
+                s &= Setpoints(i).Center.ToString & "/" & Setpoints(i).Tolerance.ToString
+            Next
+            wr.WriteLine("Center/Tol = " & s)
+            For i = 0 To mItems.Length - 1
+                ' Saved with three decimals and '.', e.g. 2.5 as "2.500". Names must not contain ';'
+                ' or '=', because ReadFromIni splits on them.
+                wr.WriteLine(mItems(i).Name & " = " & mItems(i).Sensitivity.ToString("F03", nfi))
+            Next
+        Finally
+            wr.Close()
+        End Try
     End Sub
 
     Private Sub ParseCenterTolStr(s As String)

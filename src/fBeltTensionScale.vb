@@ -361,6 +361,10 @@ Partial Public Class fBeltTensionScale
     SelCenterLabel.Location = New Point(CenterCombo.Location.X, CenterCombo.Location.Y - hThick)
     SelCenterLabel.Size = CenterCombo.Size
 
+    ' The fonts of the previous size are released before they are replaced.
+    If LocFont IsNot Nothing Then LocFont.Dispose()
+    If DigitsFont IsNot Nothing Then DigitsFont.Dispose()
+    If AxFont IsNot Nothing Then AxFont.Dispose()
     LocFont = New Drawing.Font("MS SansSerif", CSng(18.0! * AxFactor), FontStyle.Bold)
     DigitsFont = New Drawing.Font("MsSansSerif", CSng(16.0! * AxFactor), FontStyle.Regular)
     AxFont = New Drawing.Font("mssansserif", CSng(12.0! * AxFactor), FontStyle.Regular)

@@ -87,6 +87,8 @@ Public Class fLogger04Display
             NrValuesPerChannel = 32
         End Try
 
+        ' No other span can be picked until this readout has ended.
+        ComboBox1.Enabled = False
         Button1.Enabled = False
         AbortReadout = False
         ProgressBar1.Value = 0
@@ -152,6 +154,7 @@ Public Class fLogger04Display
 
                 ' The drawing code paints into PictureBox1.Image, so this bitmap must exist before
                 ' GraphDisplayInit runs.
+                If PictureboxImage IsNot Nothing Then PictureboxImage.Dispose()
                 PictureboxImage = New Bitmap(PictureBox1.Width, PictureBox1.Height)
                 PictureBox1.Image = PictureboxImage
             Else
@@ -298,9 +301,11 @@ Public Class fLogger04Display
         MinLimitCursor = CInt(Graph.AddYCursor(TemprAx, 0))
         MaxLimitCursor = CInt(Graph.AddYCursor(TemprAx, 100))
 
-        System.Drawing.Graphics.FromImage(PictureBox1.Image).Clear(System.Drawing.Color.WhiteSmoke)
-        Graph.Visible = True
-        Graph.Draw(System.Drawing.Graphics.FromImage(PictureBox1.Image))
+        Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(PictureBox1.Image)
+            g.Clear(System.Drawing.Color.WhiteSmoke)
+            Graph.Visible = True
+            Graph.Draw(g)
+        End Using
         TextBox4.Text = ""
         TextBox5.Text = ""
 
@@ -378,7 +383,9 @@ Public Class fLogger04Display
         End If
 
         ' Redraws without clearing first, unlike GraphDisplayInit and the limit handler.
-        Graph.Draw(System.Drawing.Graphics.FromImage(PictureBox1.Image))
+        Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(PictureBox1.Image)
+            Graph.Draw(g)
+        End Using
 
         Refresh()
     End Sub
@@ -430,8 +437,10 @@ Public Class fLogger04Display
         End Select
 
         ' Clears the bitmap so the previous limit lines do not stay visible.
-        System.Drawing.Graphics.FromImage(PictureBox1.Image).Clear(System.Drawing.Color.WhiteSmoke)
-        Graph.Draw(System.Drawing.Graphics.FromImage(PictureBox1.Image))
+        Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(PictureBox1.Image)
+            g.Clear(System.Drawing.Color.WhiteSmoke)
+            Graph.Draw(g)
+        End Using
 
         Refresh()
     End Sub

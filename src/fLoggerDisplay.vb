@@ -72,6 +72,8 @@ Public Class fLoggerDisplay
             DataPoints = 32
         End Try
 
+        ' No other span can be picked until this readout has ended.
+        ComboBox1.Enabled = False
         Button1.Enabled = False
         AbortReadout = False
         ProgressBar1.Value = 0
@@ -127,6 +129,7 @@ Public Class fLoggerDisplay
                 Me.Height = PictureBox1.Top + (PictureBox1.Height + 28)
                 ' The graph draws into this bitmap, and later redraws reuse it through
                 ' PictureBox1.Image.
+                If Me.PictureboxImage IsNot Nothing Then Me.PictureboxImage.Dispose()
                 Me.PictureboxImage = New Bitmap(PictureBox1.Width, PictureBox1.Height)
                 PictureBox1.Image = Me.PictureboxImage
             Else
@@ -249,9 +252,11 @@ Public Class fLoggerDisplay
         MaxLimitCursor = Graph.AddYCursor(TemprAx, 100)
 
         ' Clear the bitmap so that a new time span does not draw over the previous graph.
-        Drawing.Graphics.FromImage(PictureBox1.Image).Clear(Color.WhiteSmoke)
-        Graph.Visible = True
-        Graph.Draw(Drawing.Graphics.FromImage(PictureBox1.Image))
+        Using g As Drawing.Graphics = Drawing.Graphics.FromImage(PictureBox1.Image)
+            g.Clear(Color.WhiteSmoke)
+            Graph.Visible = True
+            Graph.Draw(g)
+        End Using
         Me.Refresh()
     End Sub
 
@@ -299,7 +304,9 @@ Public Class fLoggerDisplay
             Next i
         End If
 
-        Graph.Draw(Drawing.Graphics.FromImage(PictureBox1.Image))
+        Using g As Drawing.Graphics = Drawing.Graphics.FromImage(PictureBox1.Image)
+            Graph.Draw(g)
+        End Using
         Me.Refresh()
     End Sub
 #End Region
@@ -348,8 +355,10 @@ Public Class fLoggerDisplay
                 Graph.YCursors(MinLimitCursor).Y = 16.0
                 Graph.YCursors(MaxLimitCursor).Y = 24.0
         End Select
-        System.Drawing.Graphics.FromImage(PictureBox1.Image).Clear(Color.WhiteSmoke)
-        Graph.Draw(Drawing.Graphics.FromImage(PictureBox1.Image))
+        Using g As Drawing.Graphics = Drawing.Graphics.FromImage(PictureBox1.Image)
+            g.Clear(Color.WhiteSmoke)
+            Graph.Draw(g)
+        End Using
         Me.Refresh()
     End Sub
 #End Region

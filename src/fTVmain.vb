@@ -375,7 +375,7 @@ Partial Public Class fTVmain
         Core.BusScanUpperLimit = Integer.Parse(Settings.GetItem("BUSIF", "BUSSCANMAX", "9"))
 
         ' start interface for data-driven applications (ISSIS)
-        If Settings.GetItem("DUPOS", "SERVER", "OFF") = "On" Then
+        If Settings.GetItem("DUPOS", "SERVER", "OFF").ToUpper() = "ON" Then
             DuPos.StartServer()
             If DuPos.IsTVserverRunning Then
                 StatusBar1.Panels.Item(0).Text = "TVserver Is up, port " & DuPos.TvserverPort.ToString & "."
@@ -671,6 +671,9 @@ Partial Public Class fTVmain
         ProgressBar1.Value = 0
         ProgressBar1.Visible = True
         StatusBar1.Panels.Item(0).Text = ""
+        ' The warnings collect over all sensors of this scan.
+        MustShowOutdateWarning = False
+        MustShowOldtimerWarning = False
         Me.Refresh()
         Core.SensorScan()
         ProgressBar1.Visible = False
@@ -837,6 +840,7 @@ Partial Public Class fTVmain
         For Each t As fTiltBubble In TiltBubbles
             s = DirectCast(clIXRARIX1400Core.ScannedSensors(t.SensorIndex).Sensor, clIXRARIXTiltSensor)
             RemoveHandler s.TiltMeasured, AddressOf t.UpdateDisplay
+            RemoveHandler fTiltBubble.ViewPointChanged, AddressOf TiltBubbles_ViewPointChanged
 
             SettingName = t.Top.ToString & "," & t.Left.ToString
             If BubbleTopLeftDictionary.ContainsKey(s.BaseTeds.Location) = True Then
@@ -946,7 +950,7 @@ Partial Public Class fTVmain
 
             t.Close()
         Next
-        ToolBar1.Buttons.Item(0).Pushed = False
+        ToolBar1.Buttons.Item(3).Pushed = False
 
     End Sub
 
@@ -1010,8 +1014,6 @@ Partial Public Class fTVmain
     Public Sub SensorScanProgress(ByVal SensorIndex As Integer) Handles Core.SensorScanProgress
         Dim IsOutdated As Boolean ' True if firmware has later version
 
-        MustShowOutdateWarning = False
-        MustShowOldtimerWarning = False
         ProgressBar1.Value += 1
         If SensorIndex >= 0 Then
             If clIXRARIX1400Core.ScannedSensors(SensorIndex).Serial.Length = 5 Then
@@ -1315,6 +1317,9 @@ Partial Public Class fTVmain
                 End If
             Catch ex As Exception
                 CreateDefaultIni(Path.Combine(ProgramDataPath, "TiltView.ini"))
+                MsgBox("The INI file " & Path.Combine(Application.StartupPath, "TiltView.ini") & vbCrLf & _
+                       "could not be relocated: " & ex.Message & vbCrLf & _
+                       "A new default INI file was created in the ProgramData directory." & vbCrLf, MsgBoxStyle.Exclamation, "Error")
             End Try
         Else ' File does not exist in any case. Create default.
             CreateDefaultIni(Path.Combine(ProgramDataPath, "TiltView.ini"))
@@ -1438,9 +1443,9 @@ Partial Public Class fTVmain
                 Continue Do
             End If
             key = strLine.Substring(0, intSign)
-            key.TrimStart(CChar(" "))
+            key = key.TrimStart(CChar(" "))
             value = strLine.Substring(intSign + 1)
-            value.TrimEnd(CChar(" "))
+            value = value.TrimEnd(CChar(" "))
 
             If CurrentSection = "BUBTOPLEFT" Then
                 If BubbleTopLeftDictionary.ContainsKey(key) = False Then

@@ -29,7 +29,8 @@ Public Class fTVoptions
             New Object() {"DUPOS", "SERVER", "OFF", CheckBox8}}
     End Function
 
-    ' The DuPos server is switched on by "On", the other switches by "ON".
+    ' The DuPos server is switched on by "On" (the program reads it in any case), the other
+    ' switches by "ON".
     Private Function OnText(ByVal Key As String) As String
         Return If(Key = "SERVER", "On", "ON")
     End Function
@@ -43,7 +44,7 @@ Public Class fTVoptions
         For Each it As Object() In Items()
             Dim v As String = Settings.GetItem(CStr(it(0)), CStr(it(1)), CStr(it(2)))
             If TypeOf it(3) Is CheckBox Then
-                DirectCast(it(3), CheckBox).Checked = (v = OnText(CStr(it(1))))
+                DirectCast(it(3), CheckBox).Checked = If(CStr(it(1)) = "SERVER", v.ToUpper() = "ON", v = "ON")
             ElseIf TypeOf it(3) Is NumericUpDown Then
                 DirectCast(it(3), NumericUpDown).Value = Math.Max(1, Math.Min(9, CInt(Val(v))))
             Else

@@ -179,9 +179,9 @@ Public Class fTiltBubble
 
         'update status line
         Tempr = Temperature
-        ' Once hidden, the bar is never shown again here. Paint and Resize still read
-        ' StatusBarVisible for their height.
+        ' The bar follows StatusBarVisible, which Paint and Resize also read for their height.
         If StatusBarVisible Then
+            StatusBar1.Visible = True
             StatusBar1.Panels(0).Text = Tempr.ToString("F1") + "°C"
             StatusBar1.Panels(1).Text = SensorCalDate
             StatusBar1.Panels(2).Text = Tolerance.ToString("F1") + "°"
@@ -226,7 +226,7 @@ Public Class fTiltBubble
         If BigDigitsVisible Then
             Dim siz As SizeF 'temp
             ''get the size of the biggest string (normally always X: and Y: strings)
-            If RoundStyle = "0.05" Then 'display aligned digits
+            If RoundStyle = "0.01" Then 'display aligned digits
                 siz = g.MeasureString("X:-55,55°", DigitsFont)
             Else
                 siz = g.MeasureString("X:-55,5°", DigitsFont)
@@ -348,6 +348,11 @@ Public Class fTiltBubble
 
         ' f is a quarter of the window width. Example: width 300 gives f 75, so sizes equal their
         ' nominal points.
+        ' The fonts of the previous size are released before they are replaced.
+        If LocFont IsNot Nothing Then LocFont.Dispose()
+        If DigitsFont IsNot Nothing Then DigitsFont.Dispose()
+        If AxFont IsNot Nothing Then AxFont.Dispose()
+        If UsrFont IsNot Nothing Then UsrFont.Dispose()
         LocFont = New Font("MS SansSerif", 18 * f * FontDefaultScale, FontStyle.Bold Or FontStyle.Underline)
         DigitsFont = New Font("MsSansSerif", 18 * f * FontDefaultScale, FontStyle.Regular)
         AxFont = New Font("mssansserif", 12 * f * FontDefaultScale, FontStyle.Regular)
