@@ -12,7 +12,7 @@ Public Class SimBusRun
     Public ReadOnly IniFile As String = Path.GetTempFileName()
     Public ReadOnly RootDir As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
     Public ReadOnly Main As fTVmain = TiltView.My.MyProject.Forms.fTVmain
-    Private Server As BusSim.UdpServer
+    Public ReadOnly Server As BusSim.UdpServer
 
     Public Shared ReadOnly Property ExampleDataFile As String
         Get
