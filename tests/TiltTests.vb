@@ -15,6 +15,18 @@ Public Class TiltTests
         bus.CallMain("ToolBar1_ButtonClick", bus.Main.ToolBar1, New ToolBarButtonClickEventArgs(bus.Main.ToolBarButton1))
     End Sub
 
+    ' Sends a DuPos GetValues frame and returns the reply of two tilt sensors.
+    Private Shared Function GetValues(ByVal client As Net.Sockets.TcpClient) As Byte()
+        client.GetStream().Write(New Byte() {0, 5, 0, 4, 0}, 0, 5)
+        Dim reply(21) As Byte
+        Dim n As Integer = 0
+        Assert.True(SimBusRun.WaitFor(Function()
+                                          If client.Available > 0 Then n += client.GetStream().Read(reply, n, reply.Length - n)
+                                          Return n >= 22
+                                      End Function))
+        Return reply
+    End Function
+
     <Fact>
     Public Sub MeasureTiltShowsRecordsAndServesTheComputedTilts()
         Directory.CreateDirectory(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "IXRARIX", "TiltView"))
@@ -38,18 +50,16 @@ Public Class TiltTests
             Assert.Equal("1.0°", b(1).StatusBar1.Panels(2).Text)
 
             ' A DuPos client asks for the current values: two singles (X, Y) for each tilt sensor.
-            client.GetStream().Write(New Byte() {0, 5, 0, 4, 0}, 0, 5)
-            Dim reply(21) As Byte
-            Dim n As Integer = 0
-            Assert.True(SimBusRun.WaitFor(Function()
-                                              If client.Available > 0 Then n += client.GetStream().Read(reply, n, reply.Length - n)
-                                              Return n >= 22
-                                          End Function))
+            Dim reply() As Byte = GetValues(client)
             Assert.Equal(255, reply(0))
             Assert.Equal(4, reply(3))
             Assert.Equal(5.2F, BitConverter.ToSingle(reply, 6))
             Assert.Equal(3.1F, BitConverter.ToSingle(reply, 10))
             Assert.Equal(-0.7F, BitConverter.ToSingle(reply, 14))
+            ' The client goes and comes back; the server serves its new connection.
+            client.Close()
+            client = New Net.Sockets.TcpClient("localhost", bus.Main.DuPos.TvserverPort)
+            Assert.Equal(5.2F, BitConverter.ToSingle(GetValues(client), 6))
 
             ' The viewpoint picture of one bubble flips all of them.
             b(0).PictureBox1.GetType().GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(b(0).PictureBox1, {EventArgs.Empty})
@@ -66,6 +76,29 @@ Public Class TiltTests
             Dim cfg As String = File.ReadAllText(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "IXRARIX", "TiltView", "TiltView.cfg"))
             Assert.Contains("REAR=", cfg)
             Assert.Contains(",333", cfg)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Zeroing a 1401AT undoes its measurement: the offsets it adds are its raw tilts A and B in
+    ''' sensor units, for level and stitch mounts whose axis signs differ.
+    ''' </summary>
+    <Fact>
+    Public Sub ZeroCalibrationOf1401ATOffsetsItsRawTilts()
+        Using bus As New SimBusRun()
+            bus.Main.TvScanSensors()
+            Dim s = DirectCast(clIXRARIX1400Core.ScannedSensors(0).Sensor, clIXRARIX1401AT)
+            s.ReadTedsFromSensor()
+            For Each mount As String In {":+-L", ":-+S"}
+                Dim x, y, t As Single
+                s.Teds1401AT.MountStr = mount
+                s.Teds1401AT.CalOfsA = 0
+                s.Teds1401AT.CalOfsB = 0
+                s.TiltMeasurement(x, y, t)
+                s.CalibrateTiltZeroOffset(x, y)
+                ' RAW A = -25 and B = 40 tenths of a degree: 636 * sin(-2.5°) = -27.7, 636 * sin(4.0°) = 44.4.
+                Assert.Equal({-28, 44}, {s.Teds1401AT.CalOfsA, s.Teds1401AT.CalOfsB})
+            Next
         End Using
     End Sub
 
