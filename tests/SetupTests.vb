@@ -67,6 +67,26 @@ Public Class SetupTests
     End Sub
 
     <Fact>
+    Public Sub TiltSetupRestoresABackupWithANegativeOffset()
+        Using bus As New SimBusRun("UDP", Function(t) t.Replace("CALOFSA=0", "CALOFSA=-5"))
+            bus.Main.TvScanSensors()
+            Dim messages As New List(Of String)
+            Dim user As New Timer With {.Interval = 100, .Enabled = True}
+            AddHandler user.Tick, Sub() SimBusRun.CloseMessageBoxes(messages)
+            Edit(bus, 0, Sub(f)
+                             SetText(f, "TextBox9", Path.Combine(bus.RootDir, "backup"))
+                             Click(f, "Button1")
+                             Click(f, "Button2")
+                             Click(f, "OK_Button")
+                             If f.DialogResult <> DialogResult.OK Then f.Close()
+                         End Sub)
+            user.Dispose()
+            Assert.Empty(messages)
+            Assert.Equal(-5, ReadBack(Of clIXRARIX1401AT)(bus, 0).Teds1401AT.CalOfsA)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub BeltSetupWritesWhatTheUserChanged()
         Using bus As New SimBusRun()
             bus.Main.TvScanSensors()
@@ -84,10 +104,11 @@ Public Class SetupTests
     End Sub
 
     <Fact>
-    Public Sub LoggerSetupWritesIntervalInHoursAndResetsUptime()
+    Public Sub LoggerSetupWritesIntervalInHoursAnEmptyLocationAndResetsUptime()
         Using bus As New SimBusRun()
             bus.Main.TvScanSensors()
             Edit(bus, 3, Sub(f)
+                             SetText(f, "TextBox3", "")
                              SetText(f, "TextBox5", "2")
                              DirectCast(f.Controls("ComboBox1"), ComboBox).SelectedIndex = clIXRARIX1401H.eLogIntervalUnits.hours
                              Assert.Equal("5440.0", f.Controls("TextBox7").Text)    ' 2720 records of 2 h
@@ -97,7 +118,7 @@ Public Class SetupTests
             Dim s = ReadBack(Of clIXRARIX1401H)(bus, 3)
             Assert.Equal(2, s.Teds1401H.LogIntervalValue)
             Assert.Equal(clIXRARIX1401H.eLogIntervalUnits.hours, s.Teds1401H.LogIntervalUnit)
-            Assert.Equal("ROOM", s.BaseTeds.Location)
+            Assert.Equal("", s.BaseTeds.Location)
             Assert.Equal(0, s.Teds1401H.Uptime)     ' reset after a battery change; the data file says 12 days
         End Using
     End Sub
