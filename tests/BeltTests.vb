@@ -31,7 +31,7 @@ Public Class BeltTests
         Using bus As New SimBusRun("UDP", Function(t) t.Replace("RAW=40000", "RAW=32768"))
             ClickBeltButton(bus, True)
             Dim s As fBeltTensionScale = Scale(bus)
-            Assert.Equal({"none", "LC-100N", "LC-500N", "LC-1kN"}, s.ComboBox1.Items.Cast(Of String)().Select(Function(n) n.Trim()).ToArray())
+            Assert.Equal({"none", "LC-100N", "LC-500N", "LC-1kN"}, s.ComboBox1.Items.Cast(Of String)().ToArray())
             s.ComboBox1.SelectedIndex = 1
             s.ComboBox2.SelectedIndex = 0
             s.Button1.PerformClick()

@@ -43,8 +43,20 @@ Public Class StartTests
             Assert.Equal("HID", created.GetItem("BUSIF", "PORT", "?"))
             Assert.Equal("0.1", created.GetItem("BUBBLE", "ROUNDSTYLE", "?"))
             Assert.Single(messages)
+
+            ' An old INI whose bubble positions cannot be kept: the user is told, and a default
+            ' INI is written.
+            File.Delete(ini)
+            File.Delete(cfg)
+            Directory.CreateDirectory(cfg)
+            File.WriteAllText(old, "[TILTVIEW]" & vbCrLf & "ROOTDIR=D:\Old" & vbCrLf & "[BUBTOPLEFT]" & vbCrLf & "FRONT=10,20" & vbCrLf)
+            relocate()
+            Assert.Equal(2, messages.Count)
+            Assert.Contains("could not be relocated", messages(1))
+            Assert.True(File.Exists(ini))
         Finally
             user.Dispose()
+            If Directory.Exists(cfg) Then Directory.Delete(cfg)
             For Each f As String In {old, ini, cfg}
                 File.Delete(f)
             Next
