@@ -58,10 +58,13 @@ Public Class fChestPressure
 
         ' Readings 1 to 4 are drawn top to bottom at the same x position, each square 55 px below
         ' the previous one.
-        grph.FillRectangle(New SolidBrush(ColorFromPressVal(LinMeas1)), 206, 260, 65, 55)
-        grph.FillRectangle(New SolidBrush(ColorFromPressVal(LinMeas2)), 206, 315, 65, 55)
-        grph.FillRectangle(New SolidBrush(ColorFromPressVal(LinMeas3)), 206, 370, 65, 55)
-        grph.FillRectangle(New SolidBrush(ColorFromPressVal(LinMeas4)), 206, 425, 65, 55)
+        Using b1 As New SolidBrush(ColorFromPressVal(LinMeas1)), b2 As New SolidBrush(ColorFromPressVal(LinMeas2)),
+              b3 As New SolidBrush(ColorFromPressVal(LinMeas3)), b4 As New SolidBrush(ColorFromPressVal(LinMeas4))
+            grph.FillRectangle(b1, 206, 260, 65, 55)
+            grph.FillRectangle(b2, 206, 315, 65, 55)
+            grph.FillRectangle(b3, 206, 370, 65, 55)
+            grph.FillRectangle(b4, 206, 425, 65, 55)
+        End Using
 
     End Sub
 

@@ -333,8 +333,8 @@ Public Class fLogger04Display
 
         If (SensorsInProgress And clIXRARIXLogger.eLogSensor.Tempr) <> 0 Then
             ' Fills the array from the newest sample (ValidEndIdx) backwards. The newest point
-            ' goes to the last slot with X = 0. A count of 0 gives an empty curve.
-            NrTemprSamples = Logger.Tempr.ValidEndIdx - Logger.Tempr.ValidStartIdx
+            ' goes to the last slot with X = 0. Both valid indices count, as in the exports.
+            NrTemprSamples = Logger.Tempr.ValidEndIdx - Logger.Tempr.ValidStartIdx + 1
             ReDim Graph.Curves(TemprCurve).DataPoints(NrTemprSamples - 1)
             For SampleIdx = 0 To NrTemprSamples - 1
                 Graph.Curves(TemprCurve).DataPoints(NrTemprSamples - 1 - SampleIdx).X = CSng((-SampleIdx) * IntervalUnitMultiplicator)
@@ -342,7 +342,7 @@ Public Class fLogger04Display
             Next
         End If
         If (SensorsInProgress And clIXRARIXLogger.eLogSensor.Humi) <> 0 Then
-            NrTemprSamples = Logger.Humi.ValidEndIdx - Logger.Humi.ValidStartIdx
+            NrTemprSamples = Logger.Humi.ValidEndIdx - Logger.Humi.ValidStartIdx + 1
             ReDim Graph.Curves(HumiCurve).DataPoints(NrTemprSamples - 1)
             For SampleIdx = 0 To NrTemprSamples - 1
                 Graph.Curves(HumiCurve).DataPoints(NrTemprSamples - 1 - SampleIdx).X = CSng((-SampleIdx) * IntervalUnitMultiplicator)
@@ -350,7 +350,7 @@ Public Class fLogger04Display
             Next
         End If
         If (SensorsInProgress And clIXRARIXLogger.eLogSensor.Aux1) <> 0 Then
-            NrTemprSamples = Logger.AuxTempr1.ValidEndIdx - Logger.AuxTempr1.ValidStartIdx
+            NrTemprSamples = Logger.AuxTempr1.ValidEndIdx - Logger.AuxTempr1.ValidStartIdx + 1
             ReDim Graph.Curves(Aux1Curve).DataPoints(NrTemprSamples - 1)
             For SampleIdx = 0 To NrTemprSamples - 1
                 Graph.Curves(Aux1Curve).DataPoints(NrTemprSamples - 1 - SampleIdx).X = CSng((-SampleIdx) * IntervalUnitMultiplicator)
@@ -358,7 +358,7 @@ Public Class fLogger04Display
             Next
         End If
         If (SensorsInProgress And clIXRARIXLogger.eLogSensor.Aux2) <> 0 Then
-            NrTemprSamples = Logger.AuxTempr2.ValidEndIdx - Logger.AuxTempr2.ValidStartIdx
+            NrTemprSamples = Logger.AuxTempr2.ValidEndIdx - Logger.AuxTempr2.ValidStartIdx + 1
             ReDim Graph.Curves(Aux2Curve).DataPoints(NrTemprSamples - 1)
             For SampleIdx = 0 To NrTemprSamples - 1
                 Graph.Curves(Aux2Curve).DataPoints(NrTemprSamples - 1 - SampleIdx).X = CSng((-SampleIdx) * IntervalUnitMultiplicator)
@@ -366,7 +366,7 @@ Public Class fLogger04Display
             Next
         End If
         If (SensorsInProgress And clIXRARIXLogger.eLogSensor.Aux3) <> 0 Then
-            NrTemprSamples = Logger.AuxTempr3.ValidEndIdx - Logger.AuxTempr3.ValidStartIdx
+            NrTemprSamples = Logger.AuxTempr3.ValidEndIdx - Logger.AuxTempr3.ValidStartIdx + 1
             ReDim Graph.Curves(Aux3Curve).DataPoints(NrTemprSamples - 1)
             For SampleIdx = 0 To NrTemprSamples - 1
                 Graph.Curves(Aux3Curve).DataPoints(NrTemprSamples - 1 - SampleIdx).X = CSng((-SampleIdx) * IntervalUnitMultiplicator)
@@ -374,7 +374,7 @@ Public Class fLogger04Display
             Next
         End If
         If (SensorsInProgress And clIXRARIXLogger.eLogSensor.Aux4) <> 0 Then
-            NrTemprSamples = Logger.AuxTempr4.ValidEndIdx - Logger.AuxTempr4.ValidStartIdx
+            NrTemprSamples = Logger.AuxTempr4.ValidEndIdx - Logger.AuxTempr4.ValidStartIdx + 1
             ReDim Graph.Curves(Aux4Curve).DataPoints(NrTemprSamples - 1)
             For SampleIdx = 0 To NrTemprSamples - 1
                 Graph.Curves(Aux4Curve).DataPoints(NrTemprSamples - 1 - SampleIdx).X = CSng((-SampleIdx) * IntervalUnitMultiplicator)
