@@ -38,7 +38,7 @@ Public Class Ixrarix1407RemoteCmd
     ''' </summary>
     Public Function GetLocalIpList() As IPAddress()
         Dim host As IPHostEntry
-        host = Dns.GetHostEntry(SystemInformation.ComputerName.ToString())
+        host = Dns.GetHostEntry(SystemInformation.ComputerName)
         Return host.AddressList
     End Function
 
@@ -52,7 +52,6 @@ Public Class Ixrarix1407RemoteCmd
         Return 0
     End Function
     Public Function Open(Param1 As String, Param2 As String, ByRef errs As String) As Boolean Implements I1400ComPort.Open
-        Dim flag As Boolean = False
         Dim remIPadress As IPAddress = System.Net.IPAddress.Parse(Param1)
 
         ' Local port 13313 talks to port 13312 on the device; Connect limits the socket to
@@ -79,8 +78,6 @@ Public Class Ixrarix1407RemoteCmd
         End If
     End Function
     Public Function Close(ByRef errs As String) As Boolean Implements I1400ComPort.Close
-        Dim flag As Boolean = False
-
         UdpClient.Close()
 
         If (errs = "") Then Close = True Else Close = False
@@ -173,11 +170,10 @@ Public Class Ixrarix1407RemoteCmd
 
     End Function
     Public Function Send(SendStr As String, ByRef errs As String) As Boolean Implements I1400ComPort.Send
-        Dim BytesSent As Integer = 0
         ' A line feed ends every frame sent; the result is True whatever was sent, and errs is
         ' left unchanged.
         Dim SendBytes() As Byte = Encoding.ASCII.GetBytes(SendStr & vbLf)
-        BytesSent = UdpClient.Send(SendBytes, SendBytes.Length)
+        UdpClient.Send(SendBytes, SendBytes.Length)
         Return True
     End Function
 
@@ -188,7 +184,6 @@ Public Class Ixrarix1407RemoteCmd
     End Property
     Sub Query(BusLine As Integer, Query As String, ByRef Answer As String, TimeoutMs As Integer, ByRef errs As String) Implements I1400ComPort.Query
         Dim QSt As String
-        Dim lenSend As Integer
         Dim u As Integer = 0
 
         ' Every '#' inside the query is sent as '%', so the only '#' in the frame is the
@@ -206,7 +201,7 @@ Public Class Ixrarix1407RemoteCmd
             u += 1
             ' Each attempt reports only its own error.
             errs = ""
-            lenSend = UdpClient.Send(SendBytes, SendBytes.Length)
+            UdpClient.Send(SendBytes, SendBytes.Length)
             ' The host waits 2000 ms longer than the bus timeout the device was given.
             Answer = Me.ReceiveUdpString(TimeoutMs + 2000)
             If (Answer = "") Then
@@ -215,7 +210,6 @@ Public Class Ixrarix1407RemoteCmd
                 errs = "Com-Error: " & Answer
                 Answer = ""
             Else
-                Dim rFirst4Char As String = Answer.Substring(0, 2)
                 Dim rOkBusErr As String = Answer.Substring(2, 2)
                 If (rOkBusErr = "00") Then
                     ' The reply starts with two characters and a two-character status, then
@@ -235,9 +229,8 @@ Public Class Ixrarix1407RemoteCmd
         Exit Sub
     End Sub
     Sub Send1407(str As String, ByRef errs As String)
-        Dim BytesSent As Integer = 0
         Dim SendBytes() As Byte = Encoding.ASCII.GetBytes(str & vbLf)
-        BytesSent = UdpClient.Send(SendBytes, SendBytes.Length)
+        UdpClient.Send(SendBytes, SendBytes.Length)
     End Sub
     Public Function Receive1407(ByRef RecChars As String) As Integer
         Dim receivedData As Byte()
@@ -254,7 +247,6 @@ Public Class Ixrarix1407RemoteCmd
 
     End Function
     Sub SysCmd(Cmd As String, ByRef Answer As String, ByRef errs As String)
-        Dim Query As String = ""
         '"SID",d,cc,Ser,vv,dmy,hms
         Cmd = ":$0000F0" & Cmd
         Send1407(Cmd, errs)
@@ -289,7 +281,6 @@ Public Class Ixrarix1407RemoteCmd
         Dim scmd As String = ""
         Dim sIP As String = ""
         Dim sSub As String = ""
-        Dim lastState As String = ""
         Dim arr() As String
 
         arr = IP.Split(New Char() {"."c})
@@ -343,12 +334,11 @@ Public Class Ixrarix1409RemoteCmd 'Ethernet(IPV4) RS232 Transparent Mode
 
     Public Function GetLocalIpList() As IPAddress()
         Dim host As IPHostEntry
-        host = Dns.GetHostEntry(SystemInformation.ComputerName.ToString())
+        host = Dns.GetHostEntry(SystemInformation.ComputerName)
         Return host.AddressList
     End Function
 
     Public Function Open(Param1 As String, Param2 As String, ByRef errs As String) As Boolean Implements I1400ComPort.Open
-        Dim flag As Boolean = False
         Dim remIPadress As IPAddress = System.Net.IPAddress.Parse(Param1)
 
         UdpClient = New UdpClient(13313)
@@ -362,8 +352,6 @@ Public Class Ixrarix1409RemoteCmd 'Ethernet(IPV4) RS232 Transparent Mode
         If (errs = "") Then Open = True Else Open = False
     End Function
     Public Function Close(ByRef errs As String) As Boolean Implements I1400ComPort.Close
-        Dim flag As Boolean = False
-
         UdpClient.Close()
 
         If (errs = "") Then Close = True Else Close = False
@@ -411,10 +399,8 @@ Public Class Ixrarix1409RemoteCmd 'Ethernet(IPV4) RS232 Transparent Mode
         Return 0
     End Function
     Public Function Send(SendStr As String, ByRef errs As String) As Boolean Implements I1400ComPort.Send
-        Dim BytesSent As Integer = 0
-
         Dim SendBytes() As Byte = Encoding.ASCII.GetBytes(SendStr & vbLf)
-        BytesSent = UdpClient.Send(SendBytes, SendBytes.Length)
+        UdpClient.Send(SendBytes, SendBytes.Length)
 
         Return True
     End Function
@@ -428,7 +414,7 @@ Public Class Ixrarix1409RemoteCmd 'Ethernet(IPV4) RS232 Transparent Mode
         Dim QSt As String
         QSt = ":" & (BusLine - 1).ToString("X1") & "0000" & (TimeoutMs \ 10).ToString("X02") & Query
         Dim SendBytes() As Byte = Encoding.ASCII.GetBytes(QSt & vbLf)
-        Dim lenSend As Integer = UdpClient.Send(SendBytes, SendBytes.Length)
+        UdpClient.Send(SendBytes, SendBytes.Length)
 
         Answer = Me.ReceiveUdpString(TimeoutMs)
         ' The first 8 characters of the reply are a header; only the rest is handed back, and a
@@ -439,10 +425,8 @@ Public Class Ixrarix1409RemoteCmd 'Ethernet(IPV4) RS232 Transparent Mode
         Exit Sub
     End Sub
     Sub Send1409(str As String, ByRef errs As String)
-        Dim BytesSent As Integer = 0
-
         Dim SendBytes() As Byte = Encoding.ASCII.GetBytes(str & vbLf)
-        BytesSent = UdpClient.Send(SendBytes, SendBytes.Length)
+        UdpClient.Send(SendBytes, SendBytes.Length)
 
     End Sub
     Public Function Receive1409(ByRef RecChars As String) As Integer
@@ -460,7 +444,6 @@ Public Class Ixrarix1409RemoteCmd 'Ethernet(IPV4) RS232 Transparent Mode
         Return 0
     End Function
     Sub SysCmd(Cmd As String, ByRef Answer As String, ByRef errs As String)
-        Dim Query As String = ""
         '"SID",d,cc,Ser,vv,dmy,hms
         Cmd = ":$0000F0" & Cmd
         Send1409(Cmd, errs)
@@ -495,7 +478,6 @@ Public Class Ixrarix1409RemoteCmd 'Ethernet(IPV4) RS232 Transparent Mode
         Dim scmd As String = ""
         Dim sIP As String = ""
         Dim sSub As String = ""
-        Dim lastState As String = ""
         Dim arr() As String
 
         arr = IP.Split(New Char() {"."c})

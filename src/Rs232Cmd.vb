@@ -18,7 +18,7 @@ Public Class Rs232Cmd
         If SerialPort1.IsOpen Then
             errs = ""
             ' Discards anything already buffered so it is not taken as an answer.
-            Dim tempout As String = SerialPort1.ReadExisting()
+            SerialPort1.ReadExisting()
             Open = True
         Else
             errs = "[IF01] Open RS232 interface failed."

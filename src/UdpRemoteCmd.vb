@@ -24,7 +24,7 @@ Public Class UdpRemoteCmd
     Event RemoteCmdProgress(ByVal ProgressCounter As Integer, ByVal MaxCount As Integer)
 
     Public Function GetLocalIpList() As System.Net.IPAddress()
-        Return Net.Dns.GetHostEntry(System.Windows.Forms.SystemInformation.ComputerName.ToString).AddressList
+        Return Net.Dns.GetHostEntry(System.Windows.Forms.SystemInformation.ComputerName).AddressList
     End Function
 
     Public Function Open(ByVal Param1 As String, ByVal Param2 As String, ByRef errs As String) As Boolean Implements I1400ComPort.Open
@@ -92,11 +92,10 @@ Public Class UdpRemoteCmd
 
     Public Function Send(ByVal str As String, ByRef errs As String) As Boolean Implements I1400ComPort.Send
         Dim sendBytes As Byte()
-        Dim bytessw As Integer
         ' LF terminates each command. ASCII encoding turns non-ASCII characters into '?'.
         sendBytes = System.Text.Encoding.ASCII.GetBytes(str + vbLf)
 
-        bytessw = UdpClient.Send(sendBytes, sendBytes.Length)
+        UdpClient.Send(sendBytes, sendBytes.Length)
 
         If errs = "" Then
             Return True

@@ -79,8 +79,6 @@ Public Class clGraphCurve
         temp.Y = Single.NaN
         p1.Y = Single.NaN
 
-        Dim myBlockCont As GraphicsContainer
-
         Dim pa(1) As PointF
 
         ' Fewer than two points draw nothing, since segments start at the second point.

@@ -325,7 +325,7 @@ Public MustInherit Class clIXRARIXLogger
         ' separator.
         If Not FolderPath.EndsWith(Path.DirectorySeparatorChar) Then FolderPath = FolderPath + Path.DirectorySeparatorChar
         FolderPath = FolderPath + CleanBadChars(TestName)
-        Dim d As DirectoryInfo = Directory.CreateDirectory(FolderPath)
+        Directory.CreateDirectory(FolderPath)
 
         LocationIdentifier = CleanBadChars(LocationIdentifier)
         BaseTeds.Location = CleanBadChars(BaseTeds.Location)
@@ -513,13 +513,13 @@ Public MustInherit Class clIXRARIXLogger
             Next
             If OverwriteChannel = True Then
                 ' A single prompt covers all matching channels.
-                If MsgBox(msg, CType(MsgBoxStyle.OkCancel Or MsgBoxStyle.Question, MsgBoxStyle), "Write ISO data") = vbCancel Then
+                If MsgBox(msg, MsgBoxStyle.OkCancel Or MsgBoxStyle.Question, "Write ISO data") = vbCancel Then
                     Return False
                 End If
             End If
         Else
             ' The folder is created only when no channel list could be read.
-            Dim d As DirectoryInfo = Directory.CreateDirectory(FolderPath)
+            Directory.CreateDirectory(FolderPath)
         End If
 
         'Bestimmung bzw Zuweisung der Channelnummern für jeden Kanal

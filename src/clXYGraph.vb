@@ -1,6 +1,5 @@
 #If CONFIG = "Windows" Then
 Imports System.Drawing.Drawing2D
-Imports System.Windows.Forms.Design.AxImporter
 ''' <summary>
 ''' Klasse zur Darstellung eines XY-Diagramms
 ''' </summary>

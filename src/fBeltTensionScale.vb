@@ -315,7 +315,6 @@ Partial Public Class fBeltTensionScale
 
     DisplayRect = r
 
-    Dim LocW As Integer
     Dim LocFactor As Single 'dimension ratio for fonts and digits
     Dim HorzFactor As Integer
     Dim CenterX As Integer = DisplayRect.Width \ 2
