@@ -76,9 +76,7 @@ Public Class HidCmd
 
 #If Not Target_Is_AtWork = 1 Then
 
-        Dim OutReportBuf(60) As Byte
-        Dim AllSent As Boolean = False
-        Dim TotalBytesSent As Integer = 0
+        Dim OutReportBuf(OutReportBufLen) As Byte
         Dim IsSuccess As Boolean = False
         Dim OutDataBuf As Byte()
 

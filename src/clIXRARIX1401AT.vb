@@ -62,7 +62,6 @@ Inherits clIXRARIXTiltSensor
   Public Overrides Sub ReadTedsFromSensor()
 
     Dim Answer As String
-    Dim pos As Integer
     Dim tempi As Integer
 
   'Read TEDS Data Blocks
@@ -185,14 +184,13 @@ Inherits clIXRARIXTiltSensor
   'Serialnumber
     Dim tmp As Integer
     ' Two serial characters per word, first character in the low byte. Example: "AB" gives 65 +
-    ' 256*66 = 16961. The serial must have at least 4 characters. Tags 2 and 3 are the SERIAL1 and
-    ' SERIAL2 tags.
+    ' 256*66 = 16961. The serial must have at least 4 characters.
     tmp = Asc(BaseTeds.Serial.Chars(0)) + 256 * Asc(BaseTeds.Serial.Chars(1))
     If tmp >= 32768 Then tmp -= 65536
-    WriteSensInt(SensAdr, 2, CShort(tmp))
+    WriteSensInt(SensAdr, cSERIAL1tag, CShort(tmp))
     tmp = Asc(BaseTeds.Serial.Chars(2)) + 256 * Asc(BaseTeds.Serial.Chars(3))
     If tmp >= 32768 Then tmp -= 65536
-    WriteSensInt(SensAdr, 3, CShort(tmp))
+    WriteSensInt(SensAdr, cSERIAL2tag, CShort(tmp))
 
     ' The tolerance must fit in one byte as tenths, so 25.5 (255) is the maximum. Zero or negative
     ' values are also replaced.
@@ -384,7 +382,6 @@ Inherits clIXRARIXTiltSensor
 
   Public Overrides Sub TiltMeasurement(ByRef TiltByX As Single, ByRef TiltByY As Single, ByRef Temperature As Single, ByVal IgnoreMountInfo As Boolean)
 
-    Dim Sendstring As String
     Dim Answer As String
     Dim TiltA As Integer
     Dim TiltB As Integer
@@ -459,7 +456,6 @@ Inherits clIXRARIXTiltSensor
 
   Public Overrides Sub ReadRawvalues(ByRef RawTiltA As Integer, ByRef RawTiltB As Integer, ByRef RawTemperature As Integer)
 
-    Dim Sendstring As String
     Dim Answer As String
 
     Bif.Query("#" + CStr(BaseTeds.MyAdr) + "c", Answer, 2000)
