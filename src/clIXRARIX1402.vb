@@ -211,14 +211,14 @@ Public Class clIXRARIX1402
 
     Private Sub ParseTedsFromString(ByVal s As String)
 
-        Dim TeddSensorTypeAdded As Boolean = False  ' Teds sensor type "1400" was added(length 108)
+        Dim TedsSensorTypeAdded As Boolean = False  ' Teds sensor type "1400" was added(length 108)
 
         ' 108 characters means a five-character serial, and every field after it shifts by one
         ' (i).
         If s.Length = 107 Then
-            TeddSensorTypeAdded = False
+            TedsSensorTypeAdded = False
         ElseIf s.Length = 108 Then
-            TeddSensorTypeAdded = True
+            TedsSensorTypeAdded = True
         Else
             fTVmain.Log("[TEDS01] Teds format error (length).")
             Throw New IXRARIX1400Exception("[TEDS01] Teds format error (length).")
@@ -259,7 +259,7 @@ Public Class clIXRARIX1402
 
         Dim i As Integer
         i = 0
-        If TeddSensorTypeAdded = True Then
+        If TedsSensorTypeAdded = True Then
             i = 1
         End If
 
@@ -277,7 +277,7 @@ Public Class clIXRARIX1402
 
         BaseTeds.Location = s.Substring(80 + i, 16)
         ' Trailing spaces are padding; TedsToString pads back to 16.
-        BaseTeds.Location = BaseTeds.Location.TrimEnd(CChar((" ")))
+        BaseTeds.Location = BaseTeds.Location.TrimEnd(" "c)
 
         Teds1402.MountStr = s.Substring(96 + i, 3)
 
@@ -288,7 +288,7 @@ Public Class clIXRARIX1402
         End If
 
         BaseTeds.UserStr = s.Substring(99 + i, 8)
-        BaseTeds.UserStr = BaseTeds.UserStr.TrimEnd(CChar(" "))
+        BaseTeds.UserStr = BaseTeds.UserStr.TrimEnd(" "c)
 
     End Sub
 

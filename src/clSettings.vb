@@ -178,7 +178,7 @@ Public Partial Class clSettings
         Next s
         ' add a new SECTION Name and Key/Value pair
 
-        ReDim Preserve Section(Section.Length + 1 - 1)
+        ReDim Preserve Section(Section.Length)
         Section(Section.Length - 1).SectionName = SectionName
         Section(Section.Length - 1).ItemCount = 1
         ReDim Section(Section.Length - 1).Item(0)

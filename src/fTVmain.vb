@@ -345,7 +345,7 @@ Partial Public Class fTVmain
         SerialPort = ""
         DllPathName = ""
         Dim TarType As String = Settings.GetItem("BUSIF", "PORT", "HID")
-        Dim TarSplit() As String = TarType.Split(CChar(" "))
+        Dim TarSplit() As String = TarType.Split(" "c)
         Select Case TarSplit(0)
             Case "DLL"
                 SerialPort = TarSplit(1)
@@ -753,10 +753,10 @@ Partial Public Class fTVmain
 
                 AddHandler ts.TiltMeasured, AddressOf TiltBubbles(NumSensors - 1).UpdateDisplay
                 AddHandler fTiltBubble.ViewPointChanged, AddressOf TiltBubbles_ViewPointChanged
-                split = GetSettingBubTopLeft(ts.BaseTeds.Location, 100 + (20 * NumSensors).ToString & ",100").Split(CChar(","))
+                split = GetSettingBubTopLeft(ts.BaseTeds.Location, 100 + (20 * NumSensors).ToString & ",100").Split(","c)
                 TiltBubbles(NumSensors - 1).Top = Integer.Parse(split(0))
                 TiltBubbles(NumSensors - 1).Left = Integer.Parse(split(1))
-                split = GetSettingBubFormSize(ts.BaseTeds.Location, "300,300").Split(CChar(","))
+                split = GetSettingBubFormSize(ts.BaseTeds.Location, "300,300").Split(","c)
                 TiltBubbles(NumSensors - 1).Width = Integer.Parse(split(0))
                 TiltBubbles(NumSensors - 1).Height = Integer.Parse(split(1))
                 TiltBubbles(NumSensors - 1).Refresh()
@@ -901,7 +901,7 @@ Partial Public Class fTVmain
 
                 BeltTensionScales(NumSensors - 1).BigDigitsVisible = True
                 AddHandler BeltSensor.MeasurementResult, AddressOf BeltTensionScales(NumSensors - 1).UpdateDisplay
-                split = Settings.GetItem("BELTTOPLEFT", BeltSensor.BaseTeds.Location, "100,100").Split(CChar(","))
+                split = Settings.GetItem("BELTTOPLEFT", BeltSensor.BaseTeds.Location, "100,100").Split(","c)
                 BeltTensionScales(NumSensors - 1).Top = Integer.Parse(split(0))
                 BeltTensionScales(NumSensors - 1).Left = Integer.Parse(split(1))
                 BeltTensionScales(NumSensors - 1).Refresh()
@@ -1443,9 +1443,9 @@ Partial Public Class fTVmain
                 Continue Do
             End If
             key = strLine.Substring(0, intSign)
-            key = key.TrimStart(CChar(" "))
+            key = key.TrimStart(" "c)
             value = strLine.Substring(intSign + 1)
-            value = value.TrimEnd(CChar(" "))
+            value = value.TrimEnd(" "c)
 
             If CurrentSection = "BUBTOPLEFT" Then
                 If BubbleTopLeftDictionary.ContainsKey(key) = False Then
