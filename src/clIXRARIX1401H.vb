@@ -55,14 +55,14 @@ Public Class clIXRARIX1401H
 
     Private Function SHT15TempLin(ByVal raw As Integer) As Single
         ' 0.0392 C per count plus CalTofs in tenths. Raw 1600 gives -38.4 + 62.72 = 24.32 C.
-        Return CType((-38.4 + 0.0392 * raw + 0.1 * Teds1401H.CalTofs), Single)
+        Return -38.4 + 0.0392 * raw + 0.1 * Teds1401H.CalTofs
     End Function
 
     Private Function SHT15HumiLin(ByVal rawhumi As Integer, ByVal Temp As Single) As Single
         ' Humidity is from an 8-bit raw value, corrected by temperature away from 25 C. Raw 100 at
         ' 25 C gives -4 + 64.8 - 7.2 = 53.6 %.
-        Dim RH1 As Single = CType((-4.0 + 0.648 * rawhumi - 0.00072 * rawhumi * rawhumi), Single)
-        Return CType(((Temp - 25) * (0.01 + 0.00008 * rawhumi) + RH1), Single)
+        Dim RH1 As Single = -4.0 + 0.648 * rawhumi - 0.00072 * rawhumi * rawhumi
+        Return (Temp - 25) * (0.01 + 0.00008 * rawhumi) + RH1
     End Function
 
     Private Function KTY16Lin(ByVal raw As Integer) As Single
@@ -83,10 +83,10 @@ Public Class clIXRARIX1401H
         ' This solves R/2000 = 1 + 0.00788*dT + 0.00001937*dT^2 for dT, where 2000 ohm is the
         ' KTY16 value at 25 C. A raw value of 32768 gives about 2000 ohm, which is 25 C before the
         ' CalAuxOfs correction, counted in tenths of a degree.
-        Mytemp = (Math.Sqrt(-0.000015385600000000004 + 0.00007748 * Resistance / 2000.0) - 0.00788) / 2 / 0.00001937
+        Mytemp = (Math.Sqrt(0.00788 * 0.00788 - 4 * 0.00001937 + 0.00007748 * Resistance / 2000.0) - 0.00788) / 2 / 0.00001937
         Mytemp = Mytemp + 25 + Teds1401H.CalAuxOfs / 10.0
 
-        Return CType(Mytemp, Single)
+        Return Mytemp
     End Function
 
     Public ReadOnly Property LogIntervalSeconds() As Integer
@@ -134,11 +134,11 @@ Public Class clIXRARIX1401H
             bufsamples = 1632 * value
         End If
         If unit = eLogIntervalUnits.seconds Then
-            Return CType((bufsamples / 3600), Single)
+            Return bufsamples / 3600
         ElseIf unit = eLogIntervalUnits.minutes Then
-            Return CType((bufsamples / 60), Single)
+            Return bufsamples / 60
         Else
-            Return CType(bufsamples, Single)
+            Return bufsamples
         End If
     End Function
 
@@ -177,14 +177,14 @@ Public Class clIXRARIX1401H
 
         Temp = Val("&H" & Mid(s, 7, 2))
         ' Top 2 bits are the multiplier, bits 4-5 are the level, and the low 4 bits are the ID.
-        LogEvMul = CType(Temp \ 64, Byte)
-        LogEvLvl = CType(((Temp And 63) \ 16), Byte)
-        LogEvID = CType(Temp And 15, Byte)
+        LogEvMul = Temp \ 64
+        LogEvLvl = (Temp And 63) \ 16
+        LogEvID = Temp And 15
 
         Temp = Val("&H" & Mid(s, 9, 2))
         ' Only bit 4 survives here, so UptMon is 0 or 1.
-        UptMon = CType(((Temp And 31) \ 16), Byte)
-        UptDays = CType(Temp And 15, Byte)
+        UptMon = (Temp And 31) \ 16
+        UptDays = Temp And 15
         ' Uptime is counted in days, since the battery estimate multiplies it by 86400 seconds. It
         ' is built from two bytes: UptMon counts 300 days, UptDays counts 30 days starting at 1,
         ' LogEvLvl counts 10 days and LogEvID counts 1 day starting at 1. Example: 1, 2, 3, 4
@@ -271,7 +271,7 @@ Public Class clIXRARIX1401H
         total = (Teds1401H.BatCap * 1000.0 * 3000.0 - total) / (avgsamples * samplecurrent + loggingcurrent * 24 * 3600) ' solve for uptime
         ' Results below half a day, including negative ones, become 0.
         If total < 1 / 2 Then total = 0
-        Teds1401H.RemainingLife = CType(total, Short)
+        Teds1401H.RemainingLife = total
 
         ' Space ignored
         Dim loc1, loc2 As Integer
@@ -372,17 +372,17 @@ Public Class clIXRARIX1401H
         Temp = 0
         ' The interval is encoded as 100 - LogIntervalValue, with tens in the high nibble and
         ' units in the low nibble. Only 0..100 fit. Example: 10 gives 90, written as &H90.
-        LogEvLvl = CType((100 - Teds1401H.LogIntervalValue) \ 10, Byte)
-        LogEvID = CType((100 - Teds1401H.LogIntervalValue) Mod 10, Byte)
-        Temp2 = CType(16 * LogEvLvl + LogEvID, Byte)
+        LogEvLvl = (100 - Teds1401H.LogIntervalValue) \ 10
+        LogEvID = (100 - Teds1401H.LogIntervalValue) Mod 10
+        Temp2 = 16 * LogEvLvl + LogEvID
         Temp = Temp + Temp2
-        Temp3 = CType(Teds1401H.LogIntervalUnit, Byte) + 2
+        Temp3 = Teds1401H.LogIntervalUnit + 2
         If Teds1401H.LogIntervalUnit = eLogIntervalUnits.hours Then Temp3 = 5
         Temp = Temp + Temp3
         If Teds1401H.CalAuxOfs < 0 Then
-            Temp4 = CType(64 + Teds1401H.CalAuxOfs, Byte)
+            Temp4 = 64 + Teds1401H.CalAuxOfs
         Else
-            Temp4 = CType(Teds1401H.CalAuxOfs, Byte)
+            Temp4 = Teds1401H.CalAuxOfs
         End If
         If Teds1401H.AuxSensorType = eAuxTypes.KTY16 Then
             Temp5 = 128
@@ -391,7 +391,7 @@ Public Class clIXRARIX1401H
         Else
             Temp5 = 0
         End If
-        Temp5 = CType(Temp5 Or Temp4, Byte)
+        Temp5 = Temp5 Or Temp4
         Temp = Temp + Temp5
         ' The checksum makes the interval, unit and aux bytes plus the checksum sum to 0 modulo
         ' 256. For example, &H90 + &H03 + &H80 = 275, and 275 Mod 256 = 19, so the checksum is 256
@@ -428,7 +428,7 @@ Public Class clIXRARIX1401H
             Aux = RawAux
         Else
             ' 65535 is a marker value, not Single.NaN.
-            Aux = CType(65535, Single)          ' NaN
+            Aux = 65535          ' NaN
         End If
     End Sub
 
@@ -470,13 +470,13 @@ Public Class clIXRARIX1401H
             ' neither stored nor skipped. Decoding stops at the first position that does not hold
             ' ":".
             If Mid(recstr, idx, 1) <> ":" Then Exit Do
-            RawTemp = CType(Val("&H" & Mid(recstr, idx + 1, 4)), Integer)
+            RawTemp = Val("&H" & Mid(recstr, idx + 1, 4))
             valt = SHT15TempLin(RawTemp)
             ' Temperatures below -20 C are stored as NaN. Humidity over 110 % is NaN, over 100 %
             ' is clamped, and it is NaN whenever the temperature is.
             If valt < -20 Then valt = Single.NaN
             Me.Temp(recnt + startidx) = valt
-            RawHumi = CType(Val("&H" & Mid(recstr, idx + 6, 2)), Integer)
+            RawHumi = Val("&H" & Mid(recstr, idx + 6, 2))
             valt = SHT15HumiLin(RawHumi, Me.Temp(recnt + startidx))
             If valt > 110 Then
                 valt = Single.NaN
@@ -484,7 +484,7 @@ Public Class clIXRARIX1401H
                 valt = 100
             End If
             Me.Humi(recnt + startidx) = valt
-            RawAux = CType(Val("&H" & Mid(recstr, idx + 9, 4)), Integer)
+            RawAux = Val("&H" & Mid(recstr, idx + 9, 4))
             If Teds1401H.AuxSensorType = eAuxTypes.KTY16 Then
                 ' Val reads four hex digits as a signed 16-bit value, so &H8000 to &HFFFF come
                 ' back negative. Adding 65536 restores the unsigned reading before the range
@@ -691,7 +691,7 @@ Public Class clIXRARIX1401H
         Dim ChanList(25) As tIsoFileInfo
         Dim ChanListNew(2) As tIsoFileInfo
         Dim ChanCnt As Integer
-        Dim newChan As Boolean
+        Dim OverwriteChannel As Boolean
         Dim i As Integer
         Dim tempSpan As TimeSpan
         Dim tempTime As DateTime
@@ -743,26 +743,26 @@ Public Class clIXRARIX1401H
         OutPath = OutPath & TestName
 
         ' Codes already in the .CHN file are matched case-insensitively and keep their numbers.
-        ' newChan becomes True on any match, and the user can then cancel before the files are
+        ' OverwriteChannel becomes True on any match, and the user can then cancel before the files are
         ' overwritten.
         ChanCnt = GetIsochannelList(OutPath, TestName, ChanList)
         If ChanCnt > 0 Then
-            newChan = False
+            OverwriteChannel = False
             For i = 0 To ChanCnt - 1
                 If ChanList(i).ChannelCode.ToUpper = ChanListNew(0).ChannelCode.ToUpper Then
-                    newChan = True
+                    OverwriteChannel = True
                     ChanListNew(0).ChannelNumber = ChanList(i).ChannelNumber
                 End If
                 If ChanList(i).ChannelCode.ToUpper = ChanListNew(1).ChannelCode.ToUpper Then
-                    newChan = True
+                    OverwriteChannel = True
                     ChanListNew(1).ChannelNumber = ChanList(i).ChannelNumber
                 End If
                 If ChanList(i).ChannelCode.ToUpper = ChanListNew(2).ChannelCode.ToUpper Then
-                    newChan = True
+                    OverwriteChannel = True
                     ChanListNew(2).ChannelNumber = ChanList(i).ChannelNumber
                 End If
             Next
-            If newChan Then
+            If OverwriteChannel Then
                 If MsgBox("Overwrite existing ISO files?", MsgBoxStyle.OkCancel Or MsgBoxStyle.Question, "Write ISO data") = MsgBoxResult.Cancel Then Return False
             End If
         Else

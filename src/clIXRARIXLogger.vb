@@ -250,7 +250,7 @@ Public MustInherit Class clIXRARIXLogger
         'Entspricht Widerstandswert < ca. 16000 Ohm
         '(1 - 1000/16000) * 6,2E-6 - 3,77E-7 > 0 => is ok
 
-        r = (-0.00788 + Math.Sqrt(-1.5385600000000004E-05 + (0.00007748 * r / 2000))) / (2 * 0.00001937)
+        r = (-0.00788 + Math.Sqrt(0.00788 * 0.00788 - 4 * 0.00001937 + (0.00007748 * r / 2000))) / (2 * 0.00001937)
         'Temperaturen kleiner 0°C sind mit dieser Formel
         'zwar falsch, aber durch Einsatz am Menschen sehr selten.
         Unused_KTY16Lin = r + 25 + (CalAuxOfs / 10)
