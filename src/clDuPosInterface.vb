@@ -216,7 +216,7 @@ Public Class clDuPosInterface
                 Else
                     AddResponseByte(4)
                 End If
-                For i As Int16 = 0 To CInt(clIXRARIX1400Core.NumSensors.Total) - 1
+                For i As Int16 = 0 To clIXRARIX1400Core.NumSensors.Total - 1
                     If clIXRARIX1400Core.ScannedSensors(i).Type = clIXRARIX1400Core.eSensorTypes.IXRARIX1401AT Or _
                                           clIXRARIX1400Core.ScannedSensors(i).Type = clIXRARIX1400Core.eSensorTypes.IXRARIX1402 Then
                         AddResponseByte(clIXRARIX1400Core.NumSensors.IXRARIX1401AT + clIXRARIX1400Core.NumSensors.IXRARIX1402)
@@ -233,7 +233,7 @@ Public Class clDuPosInterface
                 Else
                     AddResponseByte(4)
                 End If
-                For i As Int16 = 0 To CInt(clIXRARIX1400Core.NumSensors.Total) - 1
+                For i As Int16 = 0 To clIXRARIX1400Core.NumSensors.Total - 1
                     If clIXRARIX1400Core.ScannedSensors(i).Type = clIXRARIX1400Core.eSensorTypes.IXRARIX1401AT Or _
                                           clIXRARIX1400Core.ScannedSensors(i).Type = clIXRARIX1400Core.eSensorTypes.IXRARIX1402 Then
                         ' Readings are looked up by the sensor's own SensorIndex, not the loop

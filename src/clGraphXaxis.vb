@@ -78,7 +78,7 @@ Public Class clGraphXaxis
     ''' <remarks></remarks>
     Public Sub New(ByVal minvalue As Single, ByVal maxvalue As Single, ByVal NumDivisions As Integer, ByVal unit As String, ByVal Label As String)
         Dim i As Integer
-        Dim dbg As Double
+        Dim DivWidth As Double
         lMinVal = minvalue
         ' Goes through the property setter after lMinVal is set, so the scale uses both new
         ' limits. lGridRect is still empty here, so xscale stays 0 until GridRect is assigned.
@@ -99,8 +99,8 @@ Public Class clGraphXaxis
         ' NumMainDivs stays -1 and Draw shows no ticks.
         If NumDivisions = -1 Then
             For i = AutoDivsLimit To 1 Step -1
-                dbg = (maxvalue - minvalue) / i
-                If (dbg - Int(dbg)) < 0.00001 Then
+                DivWidth = (maxvalue - minvalue) / i
+                If (DivWidth - Int(DivWidth)) < 0.00001 Then
                     NumDivisions = i
                     Exit For
                 End If
@@ -225,7 +225,7 @@ Public Class clGraphXaxis
         End If
 
         TickWidth = AxFont.Height 
-        ut = CSng(TickWidth * 0.5)
+        ut = TickWidth * 0.5
 
         ' Draws NumMainDivs + 1 labelled ticks including both limits. The settings dialog keeps
         ' NumMainDivs at 1 or more, which this division needs.

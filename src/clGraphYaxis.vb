@@ -192,7 +192,7 @@ Public Class clGraphYaxis
 
 
         TickWidth = AxFont.Height
-        ut = CSng(TickWidth * 0.5)
+        ut = TickWidth * 0.5
 
         If ShowGrid Then
             ' Grid lines span the grid whatever AxisBotLeft is. Only the tick marks and the axis

@@ -40,9 +40,9 @@ Public Class clLoadCellList
                 Dim i As Integer
                 Dim s As Double = 0
                 For i = 0 To mValues.Length - 1
-                    s += CDbl(mValues(i))
+                    s += mValues(i)
                 Next
-                Return s / CDbl(mValues.Length)
+                Return s / mValues.Length
             End Get
         End Property
 
@@ -73,7 +73,7 @@ Public Class clLoadCellList
                     If mValues(i) > max Then max = mValues(i)
                     If mValues(i) < min Then min = mValues(i)
                 Next
-                Return CInt(max - min)
+                Return max - min
             End Get
         End Property
 
@@ -294,7 +294,7 @@ Public Class clLoadCellList
     ''' Infinity or NaN, not an exception.
     ''' </summary>
     Public Function CalcSensitivity(RawZero As Integer, RawFixed As Integer, RefFixed As Double) As Double
-        Return CDbl(RawFixed - RawZero) / (RefFixed - 0)
+        Return (RawFixed - RawZero) / RefFixed
     End Function
 
 End Class
