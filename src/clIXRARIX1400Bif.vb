@@ -310,7 +310,7 @@ Public Class clIXRARIX1400Bif
         If CurrentComPort = tComPorts.IXRARIX1409 Then UdpHeader = ":" & (mBusLine - 1).ToString("X1") & "0000" & (200).ToString("X02")
         If CurrentComPort = tComPorts.IXRARIX1407 Then UdpHeader = "#0000BCRS" & (mBusLine - 1).ToString("X02") & (200).ToString("X02")
 
-        '2 send previous query
+        ' Send the query.
         IsPending = True
         ReceivedBusChars = ""
         CurrentQuery = Query
@@ -331,7 +331,7 @@ Public Class clIXRARIX1400Bif
         ' Counting starts at the send, and retries do not reset it. PollIntervall must be
         ' positive, because a Forms timer rejects an interval of 0 or less.
         TimeSinceQuerySended = 0
-        '3 wait until recieve complete or timeout  
+        ' PollTimer waits until the answer is complete or the time is up.
         PollTimer.Interval = PollIntervall
         PollTimer.Enabled = True
 

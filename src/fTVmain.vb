@@ -585,14 +585,13 @@ Partial Public Class fTVmain
                     If Settings.GetItem("TILTVIEW", "DEBUGWINDOW", "OFF") = "ON" Then DebugForm.Show()
 
 
-                    Dim result As System.Windows.Forms.DialogResult
-                    If clIXRARIX1400Core.ScannedSensors IsNot Nothing Then
+                                If clIXRARIX1400Core.ScannedSensors IsNot Nothing Then
                         For i = 0 To clIXRARIX1400Core.ScannedSensors.Length - 1
                             If clIXRARIX1400Core.ScannedSensors(i).Type = clIXRARIX1400Core.eSensorTypes.IXRARIX1401H Then
-                                result = LoggerDisplay.ShowDialog(Me, DirectCast(clIXRARIX1400Core.ScannedSensors(i).Sensor, clIXRARIX1401H), Quicky)
+                                LoggerDisplay.ShowDialog(Me, DirectCast(clIXRARIX1400Core.ScannedSensors(i).Sensor, clIXRARIX1401H), Quicky)
                             End If
                             If clIXRARIX1400Core.ScannedSensors(i).Type = clIXRARIX1400Core.eSensorTypes.IXRARIX1404 Then
-                                result = Logger04Display.ShowDialog(Me, DirectCast(clIXRARIX1400Core.ScannedSensors(i).Sensor, clIXRARIX1404), Quicky)
+                                Logger04Display.ShowDialog(Me, DirectCast(clIXRARIX1400Core.ScannedSensors(i).Sensor, clIXRARIX1404), Quicky)
                             End If
                         Next
                     End If
@@ -1078,17 +1077,16 @@ Partial Public Class fTVmain
             Return
         End If
 
-        Dim result As System.Windows.Forms.DialogResult
         If clIXRARIX1400Core.ScannedSensors(idx).Type = clIXRARIX1400Core.eSensorTypes.IXRARIX1401AT Then
-            result = TiltSetupDialog.ShowDialog(Me, DirectCast(clIXRARIX1400Core.ScannedSensors(idx).Sensor, clIXRARIXTiltSensor))
+            TiltSetupDialog.ShowDialog(Me, DirectCast(clIXRARIX1400Core.ScannedSensors(idx).Sensor, clIXRARIXTiltSensor))
         ElseIf clIXRARIX1400Core.ScannedSensors(idx).Type = clIXRARIX1400Core.eSensorTypes.IXRARIX1402 Then
-            result = TiltSetupDialog.ShowDialog(Me, DirectCast(clIXRARIX1400Core.ScannedSensors(idx).Sensor, clIXRARIXTiltSensor))
+            TiltSetupDialog.ShowDialog(Me, DirectCast(clIXRARIX1400Core.ScannedSensors(idx).Sensor, clIXRARIXTiltSensor))
         ElseIf clIXRARIX1400Core.ScannedSensors(idx).Type = clIXRARIX1400Core.eSensorTypes.IXRARIX1401H Then
-            result = LoggerSetupDialog.ShowDialog(Me, DirectCast(clIXRARIX1400Core.ScannedSensors(idx).Sensor, clIXRARIX1401H))
+            LoggerSetupDialog.ShowDialog(Me, DirectCast(clIXRARIX1400Core.ScannedSensors(idx).Sensor, clIXRARIX1401H))
         ElseIf clIXRARIX1400Core.ScannedSensors(idx).Type = clIXRARIX1400Core.eSensorTypes.IXRARIX1404 Then
-            result = Logger1404SetupDialog.ShowDialog(Me, DirectCast(clIXRARIX1400Core.ScannedSensors(idx).Sensor, clIXRARIX1404))
+            Logger1404SetupDialog.ShowDialog(Me, DirectCast(clIXRARIX1400Core.ScannedSensors(idx).Sensor, clIXRARIX1404))
         ElseIf clIXRARIX1400Core.ScannedSensors(idx).Type = clIXRARIX1400Core.eSensorTypes.IXRARIX1403 Then
-            result = BeltSetupDialog.ShowDialog(Me, DirectCast(clIXRARIX1400Core.ScannedSensors(idx).Sensor, clIXRARIX1403))
+            BeltSetupDialog.ShowDialog(Me, DirectCast(clIXRARIX1400Core.ScannedSensors(idx).Sensor, clIXRARIX1403))
         End If
 
     End Sub
