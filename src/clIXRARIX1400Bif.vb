@@ -431,7 +431,6 @@ Public Class clIXRARIX1400Bif
 
     Private Sub PollTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles PollTimer.Tick
 
-        Dim s As String = ""
         Dim errstr As String = ""
         Dim Abort As Boolean = False
 
@@ -581,7 +580,6 @@ Public Class clIXRARIX1400Bif
     Private Sub AkkuInterfaceEnsureOn()
 
         Dim ret As String = ""
-        Dim errs As String = ""
 
         If Not AssumeAkkuInterfaceIsOn Then
             Try

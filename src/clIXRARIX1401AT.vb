@@ -708,8 +708,8 @@ Inherits clIXRARIXTiltSensor
     ko = kg * Math.Sin(RefAngle * Math.PI / 180) * (RawPlus + RawMinus) / (RawPlus - RawMinus)
     krg = 2 * RawZero - RawPlus - RawMinus
     krg = krg * Math.Sin(RefAngle * Math.PI / 180) / (RawPlus - RawMinus)
-    ' 572.957... is 1800/pi, which turns radians into tenths of a degree.
-    krg = -572.9577951308232 * Math.Asin(krg)
+    ' 1800/pi turns radians into tenths of a degree.
+    krg = -1800 / Math.PI * Math.Asin(krg)
 
     If Axis = "A" Then
       ' Removes the temperature compensation share at the given temperature, so the stored offset
@@ -785,7 +785,7 @@ Inherits clIXRARIXTiltSensor
     ' Clamps to plus or minus kg so Asin stays within its domain.
     If k > kg Then k = CInt(kg)
     If k < -kg Then k = CInt(-kg)
-    Angle = 572.9577951308232 * Math.Asin(k / kg)
+    Angle = 1800 / Math.PI * Math.Asin(k / kg)
     k = CShort(Angle)
 
   'TLTVALOFF_32

@@ -871,12 +871,12 @@ Public Class clIXRARIX1404
     ''' returned unchanged.
     ''' </summary>
     Private Function SumInt16(ByVal i As Integer) As Integer
-        Dim int1 As Long
+        Dim sum As Long
 
         If i < 0 Then i = 65536 + i
-        int1 = CLng(CInt(i \ 256) + (i Mod 256))
+        sum = i \ 256 + (i Mod 256)
 
-        Return (int1 Mod 256)
+        Return (sum Mod 256)
     End Function
 
     ''' <summary>
@@ -994,7 +994,7 @@ Public Class clIXRARIX1404
     Private Sub ReadTrueCalibrationValues()
         Dim reply As String = ""
         Dim i As Integer
-        Dim Temprune_adjustment As Byte
+        Dim Tempr_adjustment As Byte
         Dim Humi_adjustment As Byte
 
         ' The snapshot must be taken before the "f" values overwrite Teds1404.
@@ -1026,7 +1026,7 @@ Public Class clIXRARIX1404
             Teds1404.AuxOfs(3) = SByte.Parse(reply.Substring(20, 2), System.Globalization.NumberStyles.AllowHexSpecifier)
             Teds1404.AuxScl(3) = SByte.Parse(reply.Substring(22, 2), System.Globalization.NumberStyles.AllowHexSpecifier)
 
-            Temprune_adjustment = Byte.Parse(reply.Substring(24, 2), System.Globalization.NumberStyles.AllowHexSpecifier)
+            Tempr_adjustment = Byte.Parse(reply.Substring(24, 2), System.Globalization.NumberStyles.AllowHexSpecifier)
             Humi_adjustment = Byte.Parse(reply.Substring(26, 2), System.Globalization.NumberStyles.AllowHexSpecifier)
         Else
             ' On a wrong length, mMimicTeds has already been replaced, while Teds1404 still holds

@@ -9,7 +9,7 @@ Public Class fTiltBubble
     Private Const BubbleDefaultRadius As Single = 0.55
     Private Const BubbleMinRadius As Single = 0.2
     Private Const DisplayWidth As Single = 4 ' tilt display width would be 4 degrees // should be even
-    Private Const FontDefaultScale As Single = 0.013333333333333332 '1/75
+    Private Const FontDefaultScale As Single = 1 / 75
     ''' <summary>
     ''' The averaging loops in UpdateDisplay hard-code 31 and 32.
     ''' </summary>
