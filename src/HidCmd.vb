@@ -17,20 +17,20 @@ Public Class HidCmd
 
 #If Not Target_Is_AtWork = 1 Then
 
-        Dim ui16 As UInt16
-        Dim up16 As UInt16
+        Dim Vid As UInt16
+        Dim Pid As UInt16
         Dim IsSuccess As Boolean = False
 
         Try
             ' VID and PID are hex text, so "1538" parses as 0x1538. Invalid text returns False.
-            ui16 = UInt16.Parse(Param1, Globalization.NumberStyles.AllowHexSpecifier)
-            up16 = UInt16.Parse(Param2, Globalization.NumberStyles.AllowHexSpecifier)
+            Vid = UInt16.Parse(Param1, Globalization.NumberStyles.AllowHexSpecifier)
+            Pid = UInt16.Parse(Param2, Globalization.NumberStyles.AllowHexSpecifier)
         Catch ex As Exception
             errs = "VPINV Parameter VID/PID invalid"
             Exit Function
         End Try
 
-        Hid = New IxrarixHid(ui16, up16)
+        Hid = New IxrarixHid(Vid, Pid)
         Hid.StartNotifications(errs)
         Hid.OpenDevice(errs)
 

@@ -65,7 +65,7 @@ Inherits clIXRARIXTiltSensor
     Dim tempi As Integer
 
   'Read TEDS Data Blocks
-    Bif.Query("#" + CStr(BaseTeds.MyAdr) + "i", Answer, 500)
+    Bif.Query("#" + BaseTeds.MyAdr + "i", Answer, 500)
 
   'Serial number
     BaseTeds.Serial = Answer.Substring(6, 4)
@@ -146,7 +146,7 @@ Inherits clIXRARIXTiltSensor
     Dim Answer As String
     Dim tmpi As Integer
 
-    Sendstring = "#" + CStr(BaseTeds.MyAdr) + "e" + tag.ToString("X2")
+    Sendstring = "#" + BaseTeds.MyAdr + "e" + tag.ToString("X2")
     Bif.Query(Sendstring, Answer, 500)
     ' Answers of 32768 and above are folded into the signed 16-bit range.
     tmpi = Val("&H" + Answer)
@@ -162,7 +162,7 @@ Inherits clIXRARIXTiltSensor
     Dim s As String = ""
 
     If ln = 0 Then Return s
-    Sendstring = "#" + CStr(BaseTeds.MyAdr) + "s" + tag.ToString("X2")
+    Sendstring = "#" + BaseTeds.MyAdr + "s" + tag.ToString("X2")
     Bif.Query(Sendstring, Answer, 1000)
     If Answer.Length > ln Then
       Throw New IXRARIX1400Exception("[RDT04] Answer too long")
@@ -199,7 +199,7 @@ Inherits clIXRARIXTiltSensor
     End If
 
     Dim tolint As Int16
-    Dim navirg As Integer
+    Dim LowByte As Integer
     tolint = ToInteger(10.0 * TiltTeds.LevelTol)
     ' Assumes NumberAverages stays within 0 to 255, so it cannot spill into the tolerance byte.
     tmp = tolint * 256 + Teds1401AT.NumberAverages
@@ -219,9 +219,9 @@ Inherits clIXRARIXTiltSensor
     ' Packs both temperature bytes back into one word with the same layout used when reading.
     tmp = Teds1401AT.TmprCompA
     If tmp < 0 Then tmp += 256
-    navirg = Teds1401AT.TmprCompB
-    If navirg < 0 Then navirg += 256
-    tmp = tmp * 256 + navirg
+    LowByte = Teds1401AT.TmprCompB
+    If LowByte < 0 Then LowByte += 256
+    tmp = tmp * 256 + LowByte
     If tmp >= 32768 Then tmp -= 65536
     WriteSensInt(SensAdr, cTMPCOMPtag, CShort(tmp))
   'Mount Offsets
@@ -250,7 +250,7 @@ Inherits clIXRARIXTiltSensor
     Dim Sendstring As String
     Dim Answer As String
 
-    Sendstring = "#" + CStr(sadr) + "E" + tag.ToString("X2")
+    Sendstring = "#" + sadr + "E" + tag.ToString("X2")
     Sendstring += (val.ToString("X4"))
     Bif.Query(Sendstring, Answer, 1000)
     If Answer <> "OK" Then
@@ -268,7 +268,7 @@ Inherits clIXRARIXTiltSensor
     If (Len(s) < l) Then
       l = CShort(Len(s))
     End If
-    Sendstring = "#" + CStr(sadr) + "S" + tag.ToString("X2")
+    Sendstring = "#" + sadr + "S" + tag.ToString("X2")
     Sendstring += (s.Substring(0, l) & vbLf)
     Bif.Query(Sendstring, Answer, 2000)
     If Answer <> "OK" Then
@@ -387,7 +387,7 @@ Inherits clIXRARIXTiltSensor
     Dim TiltB As Integer
     Dim TemperatureInt As Integer
 
-    Bif.Query("#" + CStr(BaseTeds.MyAdr) + "m", Answer, 2500)
+    Bif.Query("#" + BaseTeds.MyAdr + "m", Answer, 2500)
 
     ' The expected answer is "AAAA BBBB TTTT": three 4-digit hex words separated by single spaces.
     If Answer.Length <> 14 Then
@@ -416,28 +416,28 @@ Inherits clIXRARIXTiltSensor
         ' Needs MountStr of at least 4 characters. Character 3 selects level or stitch mounting,
         ' and characters 1 and 2 give the sign of each axis. In level mounting, sensor axis B maps
         ' to X; in stitch mounting, A maps to X.
-        If CStr(Teds1401AT.MountStr.Chars(3)) = "L" Then
+        If Teds1401AT.MountStr.Chars(3) = "L" Then
             ' Tiltview-Level mounted
-            If (CStr(Teds1401AT.MountStr.Chars(2)) = "-") Then
+            If (Teds1401AT.MountStr.Chars(2) = "-") Then
                 TiltByX = (-1 * (TiltB - Teds1401AT.MountOfsB)) / 10.0
             Else
                 TiltByX = (1 * (TiltB - Teds1401AT.MountOfsB)) / 10.0
             End If
 
-            If (CStr(Teds1401AT.MountStr.Chars(1)) = "-") Then
+            If (Teds1401AT.MountStr.Chars(1) = "-") Then
                 TiltByY = (1 * (TiltA - Teds1401AT.MountOfsA)) / 10.0
             Else
                 TiltByY = (-1 * (TiltA - Teds1401AT.MountOfsA)) / 10.0
             End If
         Else
             ' Tiltview-Stitch mounted
-            If (CStr(Teds1401AT.MountStr.Chars(2)) = "-") Then
+            If (Teds1401AT.MountStr.Chars(2) = "-") Then
                 TiltByX = (1 * (TiltA - Teds1401AT.MountOfsA)) / 10.0
             Else
                 TiltByX = (-1 * (TiltA - Teds1401AT.MountOfsA)) / 10.0
             End If
 
-            If (CStr(Teds1401AT.MountStr.Chars(1)) = "-") Then
+            If (Teds1401AT.MountStr.Chars(1) = "-") Then
                 TiltByY = (-1 * (TiltB - Teds1401AT.MountOfsB)) / 10.0
             Else
                 TiltByY = (1 * (TiltB - Teds1401AT.MountOfsB)) / 10.0
@@ -458,7 +458,7 @@ Inherits clIXRARIXTiltSensor
 
     Dim Answer As String
 
-    Bif.Query("#" + CStr(BaseTeds.MyAdr) + "c", Answer, 2000)
+    Bif.Query("#" + BaseTeds.MyAdr + "c", Answer, 2000)
 
     If (Not Answer.Length = 14) OrElse (Not Answer.Substring(4, 1) = " ") OrElse (Not Answer.Substring(9, 1) = " ") Then
       Throw New IXRARIX1400Exception("[RRV02] Answer format error: " & Answer)
@@ -642,26 +642,26 @@ Inherits clIXRARIXTiltSensor
 
     ' The inverse of TiltMeasurement: character 2 of the mount string gives the sign of X and
     ' character 1 that of Y.
-    If (CStr(Teds1401AT.MountStr.Chars(3)) = "L") Then
-      If (CStr(Teds1401AT.MountStr.Chars(2)) = "-") Then
+    If (Teds1401AT.MountStr.Chars(3) = "L") Then
+      If (Teds1401AT.MountStr.Chars(2) = "-") Then
         TiB = -10.0F * (TiltByX) + Teds1401AT.MountOfsB
       Else
         TiB = +10.0F * (TiltByX) + Teds1401AT.MountOfsB
       End If
 
-      If (CStr(Teds1401AT.MountStr.Chars(1)) = "-") Then  'Changed X and Y
+      If (Teds1401AT.MountStr.Chars(1) = "-") Then  'Changed X and Y
             TiA = +10.0F * (TiltByY) + Teds1401AT.MountOfsA
       Else
             TiA = -10.0F * (TiltByY) + Teds1401AT.MountOfsA
       End If
     Else
-        If (CStr(Teds1401AT.MountStr.Chars(2)) = "-") Then
+        If (Teds1401AT.MountStr.Chars(2) = "-") Then
             TiA = +10.0F * (TiltByX) + Teds1401AT.MountOfsA
         Else
             TiA = -10.0F * (TiltByX) + Teds1401AT.MountOfsA
         End If
 
-        If (CStr(Teds1401AT.MountStr.Chars(1)) = "-") Then
+        If (Teds1401AT.MountStr.Chars(1) = "-") Then
             TiB = -10.0F * (TiltByY) + Teds1401AT.MountOfsB
         Else
             TiB = +10.0F * (TiltByY) + Teds1401AT.MountOfsB

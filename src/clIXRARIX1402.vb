@@ -349,7 +349,7 @@ Public Class clIXRARIX1402
         s = s + SumInt16(CShort(ToInteger(10.0 * TiltTeds.LevelTol)))
         s = s + SumInt16(BaseTeds.ChkSum)
         s = s + SumStr(BaseTeds.Serial)
-        s = s + SumStr(CStr(BaseTeds.MyAdr))
+        s = s + SumStr(BaseTeds.MyAdr)
         s = s + SumStr(BaseTeds.CalDate.ToString("yyyy-MM-dd"))
         s = s + SumStr((BaseTeds.Location & "                ").Substring(0, 16))
         s = s + SumStr((Teds1402.MountStr & "   ").Substring(0, 3))
