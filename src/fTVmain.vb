@@ -344,26 +344,26 @@ Partial Public Class fTVmain
         ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
         SerialPort = ""
         DllPathName = ""
-        Dim TarType As String = Settings.GetItem("BUSIF", "PORT", "HID")
-        Dim TarSplit() As String = TarType.Split(" "c)
-        Select Case TarSplit(0)
+        Dim PortSetting As String = Settings.GetItem("BUSIF", "PORT", "HID")
+        Dim PortParts() As String = PortSetting.Split(" "c)
+        Select Case PortParts(0)
             Case "DLL"
-                SerialPort = TarSplit(1)
-                If TarSplit.Length = 3 Then DllPathName = TarSplit(2)
+                SerialPort = PortParts(1)
+                If PortParts.Length = 3 Then DllPathName = PortParts(2)
             Case "UDP"
-                SerialPort = TarSplit(1)
+                SerialPort = PortParts(1)
             Case "IXRARIX1409"
-                SerialPort = TarSplit(1)
+                SerialPort = PortParts(1)
                 RadioButton2.Enabled = True
             Case "IXRARIX1407"
-                SerialPort = TarSplit(1)
+                SerialPort = PortParts(1)
                 RadioButton2.Enabled = True
                 RadioButton3.Enabled = True
                 RadioButton4.Enabled = True
         End Select
 
         Try
-            Bif.Open(TarSplit(0), SerialPort, DllPathName)
+            Bif.Open(PortParts(0), SerialPort, DllPathName)
         Catch ex As Exception
             StatusBar1.Panels.Item(0).Text = ex.Message
         End Try
@@ -567,9 +567,9 @@ Partial Public Class fTVmain
 
                     ToolBar1.Refresh()
 
-                    Dim Quicky As Boolean = False
+                    Dim IsQuicklookEnabled As Boolean = False
                     If Settings.GetItem("TEMP/HUMI", "QUICKLOOK", "ON") = "ON" Then
-                        Quicky = True
+                        IsQuicklookEnabled = True
                     End If
                     LoggerDisplay.RootDir = RootDirectory
                     Logger04Display.RootDir = RootDirectory
@@ -588,10 +588,10 @@ Partial Public Class fTVmain
                                 If clIXRARIX1400Core.ScannedSensors IsNot Nothing Then
                         For i = 0 To clIXRARIX1400Core.ScannedSensors.Length - 1
                             If clIXRARIX1400Core.ScannedSensors(i).Type = clIXRARIX1400Core.eSensorTypes.IXRARIX1401H Then
-                                LoggerDisplay.ShowDialog(Me, DirectCast(clIXRARIX1400Core.ScannedSensors(i).Sensor, clIXRARIX1401H), Quicky)
+                                LoggerDisplay.ShowDialog(Me, DirectCast(clIXRARIX1400Core.ScannedSensors(i).Sensor, clIXRARIX1401H), IsQuicklookEnabled)
                             End If
                             If clIXRARIX1400Core.ScannedSensors(i).Type = clIXRARIX1400Core.eSensorTypes.IXRARIX1404 Then
-                                Logger04Display.ShowDialog(Me, DirectCast(clIXRARIX1400Core.ScannedSensors(i).Sensor, clIXRARIX1404), Quicky)
+                                Logger04Display.ShowDialog(Me, DirectCast(clIXRARIX1400Core.ScannedSensors(i).Sensor, clIXRARIX1404), IsQuicklookEnabled)
                             End If
                         Next
                     End If
@@ -1178,7 +1178,7 @@ Partial Public Class fTVmain
 
     Private Sub ListView1_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles ListView1.MouseHover
         If MustShowOutdateWarning Then
-            ToolTip1.ToolTipTitle = "TiltView 1AI27 is outdated."
+            ToolTip1.ToolTipTitle = "TiltView " & Revision & " is outdated."
             ToolTip1.Show("", ListView1, 0)
             ToolTip1.Show("Please check for an up to date version" & vbCrLf & _
             "at www.sensorvendor.example.", ListView1, 20, -80, 4000)
@@ -1405,7 +1405,7 @@ Partial Public Class fTVmain
     ' Settings are read from file only once at program start
     Private Sub ReadSettingsFillDictionaries()
         Dim strLine, key, value, CurrentSection As String
-        Dim intSign As Integer
+        Dim SignIdx As Integer
         Dim ReadStream As StreamReader = Nothing
         Dim PathName As String
 
@@ -1429,20 +1429,20 @@ Partial Public Class fTVmain
             If strLine Is Nothing Then Exit Do
             If strLine.Length < 1 Then Continue Do
             If strLine(0) = "[" Then ' Extract name of section
-                intSign = strLine.IndexOf("]")
-                CurrentSection = strLine.Substring(1, intSign - 1)
+                SignIdx = strLine.IndexOf("]")
+                CurrentSection = strLine.Substring(1, SignIdx - 1)
                 Continue Do
             End If
             If strLine.StartsWith(";") Then ' comment
                 Continue Do
             End If
-            intSign = strLine.IndexOf("=")
-            If intSign < 0 Then ' missing assignment 
+            SignIdx = strLine.IndexOf("=")
+            If SignIdx < 0 Then ' missing assignment 
                 Continue Do
             End If
-            key = strLine.Substring(0, intSign)
+            key = strLine.Substring(0, SignIdx)
             key = key.TrimStart(" "c)
-            value = strLine.Substring(intSign + 1)
+            value = strLine.Substring(SignIdx + 1)
             value = value.TrimEnd(" "c)
 
             If CurrentSection = "BUBTOPLEFT" Then

@@ -103,22 +103,22 @@ Public Class fTiltBubble
             TiltYstr = TiltY.ToString("F1") + "°"
         ElseIf RoundStyle = "0.01" Then 'determine mean of 32 readings to eliminate bubble flicker
             Dim j As Integer
-            ' The 31 and 32 here are tied to MeanCount and must change with it. The slots start at
-            ' 0, so until 32 readings have arrived the mean is pulled toward zero.
-            For j = 1 To 31 ' shift stack down
+            ' The slots start at 0, so until MeanCount readings have arrived the mean is pulled
+            ' toward zero.
+            For j = 1 To MeanCount - 1 ' shift stack down
                 MeanTiltX(j - 1) = MeanTiltX(j)
                 MeanTiltY(j - 1) = MeanTiltY(j)
             Next
-            MeanTiltX(31) = TiltByX
-            MeanTiltY(31) = TiltByY
+            MeanTiltX(MeanCount - 1) = TiltByX
+            MeanTiltY(MeanCount - 1) = TiltByY
 
             TiltX = 0 : TiltY = 0 'determine mean from stack 
-            For j = 0 To 31
+            For j = 0 To MeanCount - 1
                 TiltX += MeanTiltX(j)
                 TiltY += MeanTiltY(j)
             Next
-            TiltX = RoundNearest(TiltX / 32, 2)
-            TiltY = RoundNearest(TiltY / 32, 2) '2 digits resolution
+            TiltX = RoundNearest(TiltX / MeanCount, 2)
+            TiltY = RoundNearest(TiltY / MeanCount, 2) '2 digits resolution
             TiltXstr = TiltX.ToString("F2") + "°"
             TiltYstr = TiltY.ToString("F2") + "°"
         Else
