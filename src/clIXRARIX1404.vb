@@ -1039,7 +1039,7 @@ Public Class clIXRARIX1404
         Dim CTemp As Single
         ' The decode is (raw - 3600) / 80 plus the working offset in tenths: raw 5600 with offset
         ' 5 gives 25 + 0.5 = 25.5.
-        CTemp = (((CInt(raw) - 3600) / 80) + (Teds1404.CalOffsetTempr / 10))
+        CTemp = (((raw - 3600) / 80) + (Teds1404.CalOffsetTempr / 10))
         Return CTemp
     End Function
 
@@ -1064,7 +1064,7 @@ Public Class clIXRARIX1404
                 ret = TemprDecodeRevC(RawTmpr, Teds1404.CalOffsetTempr, Teds1404.CalScaleTempr)
             End If
         ElseIf (mGeneration = 2) Then
-            ret = (CInt(RawTmpr) - 3600) / 80
+            ret = (RawTmpr - 3600) / 80
         End If
         Return ret
     End Function
@@ -1080,7 +1080,7 @@ Public Class clIXRARIX1404
                 ret = HumiDecodeRevC(RawHumi, Teds1404.CalOffsetHumi, Teds1404.CalScaleHumi)
             End If
         ElseIf (mGeneration = 2) Then
-            ret = CInt(RawHumi) / 2
+            ret = RawHumi / 2
         End If
         Return ret
     End Function
@@ -1096,7 +1096,7 @@ Public Class clIXRARIX1404
             If (mReadoutFormat = 0 Or mReadoutFormat = 1) Then
                 ret = Pt1000Celsius(RawValue, MimicTeds.AuxOfs(Sensor), MimicTeds.AuxScl(Sensor))
             ElseIf (mReadoutFormat = 2) Then
-                ret = (CInt(RawValue) - 3600) / 80
+                ret = (RawValue - 3600) / 80
             End If
 
         End If
@@ -1834,7 +1834,7 @@ Public Class clIXRARIX1404
                 Else
                     ' The scaled format is (raw - 3600) / 80, so raw 4400 gives 10.0; no
                     ' calibration offsets are applied.
-                    MyBase.ReadoutInfo.Tempr(rh) = (CInt(r) - 3600) / 80
+                    MyBase.ReadoutInfo.Tempr(rh) = (r - 3600) / 80
                 End If
                 cidx += (r \ 256) + (r And &HFF)
                 recidx = recidx + 4
@@ -1852,7 +1852,7 @@ Public Class clIXRARIX1404
                     MyBase.ReadoutInfo.Humi(rh) = h
                 Else
                     ' Humidity is raw / 2: raw 90 gives 45.0.
-                    MyBase.ReadoutInfo.Humi(rh) = CInt(h) / 2
+                    MyBase.ReadoutInfo.Humi(rh) = h / 2
                 End If
                 cidx += h
                 recidx = recidx + 2
@@ -1869,7 +1869,7 @@ Public Class clIXRARIX1404
                 If MyBase.ReadoutInfo.IsRawData Then
                     MyBase.ReadoutInfo.Aux1(rh) = r
                 Else
-                    MyBase.ReadoutInfo.Aux1(rh) = (CInt(r) - 3600) / 80
+                    MyBase.ReadoutInfo.Aux1(rh) = (r - 3600) / 80
                 End If
                 cidx += (r \ 256) + (r And &HFF)
                 recidx = recidx + 4
@@ -1886,7 +1886,7 @@ Public Class clIXRARIX1404
                 If MyBase.ReadoutInfo.IsRawData Then
                     MyBase.ReadoutInfo.Aux2(rh) = r
                 Else
-                    MyBase.ReadoutInfo.Aux2(rh) = (CInt(r) - 3600) / 80
+                    MyBase.ReadoutInfo.Aux2(rh) = (r - 3600) / 80
                 End If
                 cidx += (r \ 256) + (r And &HFF)
                 recidx = recidx + 4
@@ -1903,7 +1903,7 @@ Public Class clIXRARIX1404
                 If MyBase.ReadoutInfo.IsRawData Then
                     MyBase.ReadoutInfo.Aux3(rh) = r
                 Else
-                    MyBase.ReadoutInfo.Aux3(rh) = (CInt(r) - 3600) / 80
+                    MyBase.ReadoutInfo.Aux3(rh) = (r - 3600) / 80
                 End If
                 cidx += (r \ 256) + (r And &HFF)
                 recidx = recidx + 4
@@ -1920,7 +1920,7 @@ Public Class clIXRARIX1404
                 If MyBase.ReadoutInfo.IsRawData Then
                     MyBase.ReadoutInfo.Aux4(rh) = r
                 Else
-                    MyBase.ReadoutInfo.Aux4(rh) = (CInt(r) - 3600) / 80
+                    MyBase.ReadoutInfo.Aux4(rh) = (r - 3600) / 80
                 End If
                 cidx += (r \ 256) + (r And &HFF)
                 recidx = recidx + 4
