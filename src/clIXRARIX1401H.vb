@@ -743,8 +743,8 @@ Public Class clIXRARIX1401H
         OutPath = OutPath & TestName
 
         ' Codes already in the .CHN file are matched case-insensitively and keep their numbers.
-        ' OverwriteChannel becomes True on any match, and the user can then cancel before the files are
-        ' overwritten.
+        ' OverwriteChannel becomes True on any match, and the user can then cancel before the files
+        ' are overwritten.
         ChanCnt = GetIsochannelList(OutPath, TestName, ChanList)
         If ChanCnt > 0 Then
             OverwriteChannel = False
